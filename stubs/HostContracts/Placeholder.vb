@@ -1,0 +1,2 @@
+Namespace Skidata
+End Namespace

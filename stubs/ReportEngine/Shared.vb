@@ -1,0 +1,2 @@
+Namespace CrystalDecisions.Shared
+End Namespace
