@@ -1,2 +1,0 @@
-Namespace CrystalDecisions.Shared
-End Namespace
