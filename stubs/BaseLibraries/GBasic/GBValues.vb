@@ -148,6 +148,13 @@ Namespace GBasic
             Return Date.Now.ToString("yyyyMMddHHmmssfff", CultureInfo.InvariantCulture)
         End Function
 
+        ''' <summary>
+        ''' The date in the database's reversed form, yyyyMMdd (used in file names).
+        ''' </summary>
+        Public Function DateFormatStringRevDB() As String
+            Return Value.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
+        End Function
+
         Public Sub ParseStringRevDB(ByVal text As String)
             Value = Date.ParseExact(text, {"yyyyMMdd", "yyyyMMddHHmmss", "yyyyMMddHHmmssfff"}, CultureInfo.InvariantCulture, DateTimeStyles.None)
         End Sub
