@@ -72,7 +72,7 @@ Public Class GLogoutService
         ' below, because that block checks result.Value again.
         If result.Value AndAlso login.LoginMode = LoginModeEnum.LoginLogout Then
             If Not GSDControl.GSDControl.MyInstance.UnLockDatabase() Then
-                result = New ValidationView(False, GGCashDeskService.GetExceptionString())
+                result = New ValidationView(False, HelperModule.GetExceptionString())
             End If
         End If
 
@@ -83,14 +83,14 @@ Public Class GLogoutService
                 ' Or sets only the ShiftMovAY bit and keeps the other status bits.
                 GGlobal.MyGSale.SCashState.Status = GGlobal.MyGSale.SCashState.Status Or (ECashStateStatus.ShiftMovAY)
                 If (Not GShiftService.MyInstance.UpdateSCashState(login, False, False)) Then
-                    result = New ValidationView(False, GGCashDeskService.GetExceptionString())
+                    result = New ValidationView(False, HelperModule.GetExceptionString())
                 End If
             ElseIf ((GGCashDeskService.MyInstance.LastShiftStatusOnLogin And ECashStateStatus.ShiftMovAY) <> ECashStateStatus.ShiftMovAY AndAlso
                    (GGlobal.MyGSale.SCashState.Status And ECashStateStatus.ShiftMovAY) = ECashStateStatus.ShiftMovAY) Then
                 ' And Not clears only the ShiftMovAY bit.
                 GGlobal.MyGSale.SCashState.Status = GGlobal.MyGSale.SCashState.Status And Not (ECashStateStatus.ShiftMovAY)
                 If (Not GShiftService.MyInstance.UpdateSCashState(login, False, False)) Then
-                    result = New ValidationView(False, GGCashDeskService.GetExceptionString())
+                    result = New ValidationView(False, HelperModule.GetExceptionString())
                 End If
             End If
         End If

@@ -186,7 +186,7 @@ Public Class GPaymentAdditionalDataService
         Dim MySOperation As GSale.GSOperation = New GSale.GSOperation()
 
         If Not (GGlobal.MyGSale.FindSOperation(SOperationCode, MySOperation)) Then
-            Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+            Return New ValidationView(False, HelperModule.GetExceptionString())
         End If
 
         Dim MoreInfo As GData.GMoreInfo = HelperModule.GetGMoreInfo(attribute.AttributeTypeId)
@@ -203,18 +203,18 @@ Public Class GPaymentAdditionalDataService
                 ' The second argument is True only while BeginPersistence has not been called on
                 ' the cash desk service.
                 If Not MySOperation.DeleteSPaymentMoreInfo(MySPaymentMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled) Then
-                    Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+                    Return New ValidationView(False, HelperModule.GetExceptionString())
                 End If
             Else
                 If Not MySOperation.UpdateSPaymentMoreInfo(MySPaymentMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled) Then
-                    Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+                    Return New ValidationView(False, HelperModule.GetExceptionString())
                 End If
             End If
         Else
             ' A new row takes both the company code and the code from the attribute type id.
             MySPaymentMoreInfo.CompanyCode = GBasic.GGBasic.GetCompanyCodeFromId(attribute.AttributeTypeId)
             MySPaymentMoreInfo.Code = GBasic.GGBasic.GetCodeFromId(attribute.AttributeTypeId)
-            MySPaymentMoreInfo.Info.Value = GGCashDeskService.FormatMoreInfoValueToString(MoreInfo, attribute.Value)
+            MySPaymentMoreInfo.Info.Value = HelperModule.FormatMoreInfoValueToString(MoreInfo, attribute.Value)
             If MoreInfo.MIType = EMoreInfoType.Photo Then
                 ' For a photo, the value is a file name in the temporary photo folder. If that
                 ' file exists, it is saved to shared storage before the row is added.
@@ -228,7 +228,7 @@ Public Class GPaymentAdditionalDataService
             If (MySPaymentMoreInfo.Info.Value <> String.Empty) Then
                 ' In a new row, the old value is irrelevant
                 If (Not MySOperation.AddNewSPaymentMoreInfo(MySPaymentMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)) Then
-                    Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+                    Return New ValidationView(False, HelperModule.GetExceptionString())
                 End If
             End If
         End If
@@ -253,7 +253,7 @@ Public Class GPaymentAdditionalDataService
         Dim MySOperation As GSale.GSOperation = New GSale.GSOperation()
 
         If Not (GGlobal.MyGSale.FindSOperation(SOperationCode, MySOperation)) Then
-            Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+            Return New ValidationView(False, HelperModule.GetExceptionString())
         End If
 
         Dim MySPaymentMoreInfo As GSale.GSPaymentMoreInfo = New GSale.GSPaymentMoreInfo()
@@ -264,7 +264,7 @@ Public Class GPaymentAdditionalDataService
         End If
 
         If Not (MySOperation.DeleteSPaymentMoreInfo(MySPaymentMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)) Then
-            Return New ValidationView(False, GGCashDeskService.GetExceptionString())
+            Return New ValidationView(False, HelperModule.GetExceptionString())
         End If
 
         Return New ValidationView(True)

@@ -1408,7 +1408,7 @@ Public Class GTransactionService : Inherits TransactionService
 
 
 		' If quantity is 0 or negative, LogicalDeletion is not authorized
-		If productOperation.Quantity <= 0 AndAlso (login Is Nothing OrElse login.LoginMode <> GLoginService.GLoginMode.CashDesk) Then Return New ValidationView(False, FindMessage(LocalizationEnum.ProductOperationCannotBeRemoved))
+		If productOperation.Quantity <= 0 AndAlso (login Is Nothing OrElse login.LoginMode <> LoginModeEnum.CashDesk) Then Return New ValidationView(False, FindMessage(LocalizationEnum.ProductOperationCannotBeRemoved))
 
 
 		Dim productIssuingStatusView As ProductOperationIssuingStatusView = IssuingServiceManager.MyInstance.GetProductOperationIssuingStatus(login, shift, transaction, productOperation)
@@ -1478,7 +1478,7 @@ Public Class GTransactionService : Inherits TransactionService
 		If referedOperation.CautionInternalRef <> 0 Then Return New ValidationView(False, FindMessage(LocalizationEnum.DepositProductOperationCannotBeCancelled))
 
 		' If quantity is 0 or negative, total cancelled is not authorized
-		If productOperation.Quantity <= 0 AndAlso (login Is Nothing OrElse login.LoginMode <> GLoginService.GLoginMode.CashDesk) Then Return New ValidationView(False, FindMessage(LocalizationEnum.NegativeProductOperationCannotBeCancelled))
+		If productOperation.Quantity <= 0 AndAlso (login Is Nothing OrElse login.LoginMode <> LoginModeEnum.CashDesk) Then Return New ValidationView(False, FindMessage(LocalizationEnum.NegativeProductOperationCannotBeCancelled))
 
 		' Check if not already logically cancelled
 		If (mode And ProductCancellationModeEnum.Financial) <> 0 AndAlso referedOperation.NumberOfPrinted <> -2 AndAlso referedOperation.RealNumberOfPrinted = 0 AndAlso referedOperation.IssuingErrorsAlreadyCancelled.Value Then
@@ -2747,7 +2747,7 @@ Public Class GTransactionService : Inherits TransactionService
 			' Last operation if End Of Transaction / Hose End :
 			' Calcul du montant restant à payer
 
-			If login IsNot Nothing AndAlso (login.LoginMode <> GLoginService.GLoginMode.Cashier) AndAlso (login.LoginMode <> GLoginService.GLoginMode.Attendant) Then
+			If login IsNot Nothing AndAlso (login.LoginMode <> LoginModeEnum.Cashier) AndAlso (login.LoginMode <> LoginModeEnum.Attendant) Then
 
 				Dim operationAmount As Double
 				Dim operationGroupAmount As Double

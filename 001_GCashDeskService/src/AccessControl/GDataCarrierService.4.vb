@@ -47,7 +47,7 @@ Namespace AccessControl
             ' through the last permission read and finds them by permission id under "UPID". That
             ' includes sales history when no company was found. Without a company no operation is
             ' found and the report has only headers.
-            If reportType = SaleOperationsReportType.SalesHistory AndAlso gcompany IsNot Nothing Then
+            If reportType = SaleOperationsReportType.DataCarrier AndAlso gcompany IsNot Nothing Then
 
                 Dim moreInfo As New GMoreInfo
                 If moreInfo.Find(gcompany.Code, New GBString("CTNUM")) = True Then

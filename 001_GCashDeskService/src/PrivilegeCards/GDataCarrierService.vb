@@ -42,7 +42,7 @@ Namespace PrivilegeCards
       End If
 
       ' Reads the last permission data for this login, product operation and carrier.
-      Dim gApplications As GLastReadPermissionData = GLastReadPermissionData.GetLastReadPermissionData(login, productOperation, dataCarrier)
+      Dim gApplications As GSDControl.IReaderPermission.ReadPermissionData = GLastReadPermissionData.GetLastReadPermissionData(login, productOperation, dataCarrier)
 
       ' No permission data
       If String.IsNullOrEmpty(gApplications.SerialNumberAndChipId) Then

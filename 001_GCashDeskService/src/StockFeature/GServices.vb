@@ -32,7 +32,7 @@ Namespace StockFeature
             ' CancelProductOperation reloads every operation by transaction id itself.
             If GGlobal.MyGSale.FindAllSOperationsFromTransactionEx(GGlobal.MyGSale.SCashState.CompanyCode,
                                             GGlobal.MyGSale.SCashState.InternalRef,
-                                            Integer.Parse(transaction.Id),
+                                            Integer.Parse(transactionToCancel.Id),
                                             GSale.GDeclaration.FindFirstSOperationFromTransactionModeEnum.All,
                                             ListOfOperations) AndAlso ListOfOperations.Count > 0 Then
                 'Cancellation of the ProductOperations of the transaction before cancel the transaction
@@ -211,7 +211,7 @@ Namespace StockFeature
                 Next
             End If
 
-            If StockHelper.IsContingentEnabled AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.Sale Then
+            If StockHelper.IsContingentEnabled AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.None Then
                 _FlowToAdd.Clear()
                 Dim aSOperation As GSale.GSOperation = New GSale.GSOperation
                 If Not GGlobal.MyGSale.FindSOperation(CDbl(productOperation.Id), aSOperation) Then
@@ -307,7 +307,7 @@ Namespace StockFeature
                 Next
             End If
 
-            If StockHelper.IsContingentEnabled AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.Sale Then
+            If StockHelper.IsContingentEnabled AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.None Then
                 ' Capacity records prepared during validation are inserted only for Sale
                 ' transactions, matching the condition under which they were built.
                 For Each flowToCreate In _FlowToAdd
@@ -366,7 +366,7 @@ Namespace StockFeature
                 For Each op As GSale.GSOperation In listOps
 
                     'Contingent management for cancelation in Sale Transaction
-                    If StockHelper.IsContingentEnabled AndAlso IsCancelation(op, mode) AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.Sale Then
+                    If StockHelper.IsContingentEnabled AndAlso IsCancelation(op, mode) AndAlso HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.None Then
                         StockHelper.FillContingentList(op)
                         If StockHelper.ContingentList.Count > 0 Then
                             If Not StockHelper.DoesContingentWorkWithPerformance() Then
@@ -509,7 +509,7 @@ Namespace StockFeature
                     End If
                     If StockHelper.IsContingentEnabled Then
                         Dim CalCode As String = String.Empty
-                        If HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.Sale Then
+                        If HelperModule.GetTransactionOrderMode(transaction) = HelperModule.OrderModeEnum.None Then
                             StockHelper.FillContingentList(aSOperation)
                             If StockHelper.ContingentList.Count > 0 AndAlso
                                 Not StockHelper.MICals Is Nothing AndAlso

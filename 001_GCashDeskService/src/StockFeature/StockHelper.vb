@@ -111,7 +111,7 @@ Module StockHelper
                                                                                     New GBasic.GBString(login.CompanyId), _
                                                                                     GetCodeFromId(login.SaleProfileId), _
                                                                                     New GBasic.GBString(login.CompanyId), _
-                                                                                    MyInstance.CashDesk.Code, _
+                                                                                    GGCashDeskService.MyInstance.CashDesk.Code, _
                                                                                     GetCodeFromId(login.UserId)), _
                                                                   _articleTicketList, _stockList) AndAlso _stockList.Count > 0
 
@@ -159,7 +159,7 @@ Module StockHelper
             .Quantity = Quantity
             .InternalRef = GGlobal.MyGBasic.InternalRef
             .InsertUserCode.Value = GGlobal.MyGSale.SCashState.UserCode.Value
-            .InsertCashDeskCode.Value = MyInstance.CashDesk.Code.Value
+            .InsertCashDeskCode.Value = GGCashDeskService.MyInstance.CashDesk.Code.Value
 
             ' Transmit the CashDeskCompanyCode to update Flow on Linked Stock
             .InsertCashDeskCompanyCode.Value = login.CompanyId
