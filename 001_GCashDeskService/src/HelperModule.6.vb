@@ -7,14 +7,6 @@ Partial Module HelperModule
 
 #Region "Declarations"
 
-    ''' <summary>
-    ''' These ids are compared with InvoiceReportView.Id in GetInvoicePreference. Changing a
-    ''' value changes which branch a report takes.
-    ''' </summary>
-    Friend Const _cStandardInvoiceId As String = "StandardInvoice"
-    Friend Const _cReducedInvoiceId As String = "ReducedInvoice"
-    Friend Const _cB2BCustomerInvoiceId As String = "B2BCustomerInvoice"
-    Friend Const _cOrderInvoiceId As String = "OrderInvoice"
 
 #End Region
 

@@ -25,6 +25,10 @@ Const _cLocalizationDomain As Integer = 6
 
 #Region "Invoice Type Ids"
 
+    ''' <summary>
+    ''' These ids are compared with InvoiceReportView.Id in GetInvoicePreference. Changing a
+    ''' value changes which branch a report takes.
+    ''' </summary>
     Friend Const _cStandardInvoiceId As String = "StandardInvoice"
 	Friend Const _cReducedInvoiceId As String = "ReducedInvoice"
 	Friend Const _cB2BCustomerInvoiceId As String = "B2BCustomerInvoice"
