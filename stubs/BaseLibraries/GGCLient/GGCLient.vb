@@ -23,6 +23,7 @@ Namespace GGCLient
     End Class
 
     Public Class GGGCLient
+        Implements GBasic.IServerManager
         Friend Const StoreName As String = "GGCLient"
         Private _connected As Boolean
         Private _depth As Integer
@@ -59,13 +60,13 @@ Namespace GGCLient
             End Get
         End Property
 
-        Public ReadOnly Property Name As String
+        Public ReadOnly Property Name As String Implements GBasic.IServerManager.Name
             Get
                 Return StoreName
             End Get
         End Property
 
-        Public ReadOnly Property IsConnected As Boolean
+        Public ReadOnly Property IsConnected As Boolean Implements GBasic.IServerManager.IsConnected
             Get
                 Return _connected
             End Get
@@ -93,12 +94,12 @@ Namespace GGCLient
             End Try
         End Function
 
-        Public Function Reconnect() As Boolean
+        Public Function Reconnect() As Boolean Implements GBasic.IServerManager.Reconnect
             _connected = Not ServerDown
             Return CheckLink("GGGCLient", "Reconnect")
         End Function
 
-        Public Function TestConnection(ByVal updateStatus As Boolean) As Boolean
+        Public Function TestConnection(ByVal updateStatus As Boolean) As Boolean Implements GBasic.IServerManager.TestConnection
             If updateStatus Then _connected = Not ServerDown
             Return Not ServerDown
         End Function

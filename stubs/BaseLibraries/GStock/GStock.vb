@@ -126,6 +126,7 @@ Namespace GStock
     ''' The link to the stock server, as the on-line view shows it.
     ''' </summary>
     Public Class GStockServerManager
+        Implements GBasic.IServerManager
         Private _connected As Boolean
 
         ''' <summary>
@@ -134,24 +135,24 @@ Namespace GStock
         ''' </summary>
         Public Property ServerDown As Boolean
 
-        Public ReadOnly Property IsConnected As Boolean
+        Public ReadOnly Property IsConnected As Boolean Implements GBasic.IServerManager.IsConnected
             Get
                 Return _connected
             End Get
         End Property
 
-        Public ReadOnly Property Name As String
+        Public ReadOnly Property Name As String Implements GBasic.IServerManager.Name
             Get
                 Return GGStock.StoreName
             End Get
         End Property
 
-        Public Function Reconnect() As Boolean
+        Public Function Reconnect() As Boolean Implements GBasic.IServerManager.Reconnect
             _connected = Not ServerDown
             Return CheckLink("GStockServerManager", "Reconnect")
         End Function
 
-        Public Function TestConnection(ByVal updateStatus As Boolean) As Boolean
+        Public Function TestConnection(ByVal updateStatus As Boolean) As Boolean Implements GBasic.IServerManager.TestConnection
             If updateStatus Then _connected = Not ServerDown
             Return Not ServerDown
         End Function
