@@ -17,9 +17,6 @@ Namespace GCard
     End Class
 
     Public Class GGCard
-        Private _cashier As GData.GCashier
-        Private _allowed As Boolean
-
         ''' <summary>
         ''' The loyalty card shown in the current sale.
         ''' </summary>
@@ -35,16 +32,17 @@ Namespace GCard
             End Try
         End Function
 
+        ''' <summary>
+        ''' Nothing depends on the cashier here.
+        ''' </summary>
         Public Sub InitAfterConnect(ByVal cashier As GData.GCashier)
-            _cashier = cashier
         End Sub
 
         ''' <summary>
         ''' Whether the company has loyalty cards: True when a management model is set for it.
         ''' </summary>
         Public Function Allow(ByVal companyCode As GBasic.GBString) As Boolean
-            _allowed = New GCardManagementModel().ExistsFor(companyCode.Value)
-            Return _allowed
+            Return New GCardManagementModel().ExistsFor(companyCode.Value)
         End Function
 
         Public Function FindManagementModel(ByVal companyCode As String, ByVal cardType As GData.GDeclaration.ECardType, ByVal contractCode As String, ByRef model As GCardManagementModel) As Boolean

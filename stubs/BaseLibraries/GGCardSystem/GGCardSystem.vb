@@ -13,14 +13,14 @@ Namespace GGCardSystem
     End Class
 
     Public Class GGGCardSystem
-        Private _cashier As GData.GCashier
-
         Public Function Init() As Boolean
             Return True
         End Function
 
+        ''' <summary>
+        ''' Nothing depends on the cashier here.
+        ''' </summary>
         Public Sub InitAfterConnect(ByVal cashier As GData.GCashier)
-            _cashier = cashier
         End Sub
     End Class
 

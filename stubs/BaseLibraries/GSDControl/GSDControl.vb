@@ -375,7 +375,7 @@ Namespace GSDControl
         ''' The status now: a block whose period is over, or not begun, leaves the card OK.
         ''' </summary>
         Friend Function CurrentStatus() As DataCarrierStatusEnum
-            If Status <> DataCarrierStatusEnum.OK AndAlso Status <> DataCarrierStatusEnum.None AndAlso
+            If Status <> DataCarrierStatusEnum.OK AndAlso
                ((BlockEnd <> Date.MinValue AndAlso BlockEnd < Now) OrElse BlockStart > Now) Then Return DataCarrierStatusEnum.OK
             Return Status
         End Function
@@ -708,8 +708,8 @@ Namespace GSDControl
     End Class
 
     Public Enum DataCarrierStatusEnum
-        None = 0
-        OK = 1
+        OK = 0
+        None = 1
         Blocked = 2
         BlockedApplication = 3
         IsPrintedBlocked = 4
@@ -875,10 +875,11 @@ Namespace GSDControl
         End Function
 
         ''' <summary>
-        ''' The card of a barcode; Nothing when no card has it.
+        ''' The card of a barcode (or of a serial number typed without its chip type); Nothing when
+        ''' no card has it.
         ''' </summary>
         Public Shared Sub ReadPermissionsBarCode(ByVal companyId As String, ByVal barCode As String, ByRef dataCarrierId As DataCarrierIdView)
-            Dim carrier = GDataCarrier.FindBarCode(barCode)
+            Dim carrier = If(GDataCarrier.FindBarCode(barCode), GDataCarrier.Find(barCode))
             dataCarrierId = If(carrier Is Nothing, Nothing, New DataCarrierIdView(carrier.ChipType, carrier.SerialNumber))
         End Sub
 
