@@ -340,7 +340,11 @@ Namespace GDevice
                 request.StatusText = NextFailureText
                 NextFailureStatus = Nothing
                 NextFailureText = ""
-            ElseIf request.RequestType = GDeclaration.ERequestType.Recycle Then
+                Write(request, request.Status.ToString() & " (" & request.StatusText & ")")
+                Return
+            End If
+            request.StatusText = ""
+            If request.RequestType = GDeclaration.ERequestType.Recycle Then
                 If request.SerialNumber.Value <> "" Then
                     request.RRecycledKeycards.Add(request.SerialNumber.Value)
                     request.NumberOfPrinted = 1
@@ -352,7 +356,7 @@ Namespace GDevice
                 request.NumberOfPrinted += 1
                 request.Status = GDeclaration.ERequestStatus.SUPPORT_ADDED
             End If
-            Write(request, request.Status.ToString() & If(request.StatusText = "", "", " (" & request.StatusText & ")"))
+            Write(request, request.Status.ToString())
         End Sub
 
         ''' <summary>
@@ -364,9 +368,9 @@ Namespace GDevice
                                     request.RequestType, request.Code.Value, request.Description, request.CompanyCode.Value, request.CashDeskCode.Value,
                                     request.TicketCode.Value, request.PriceGroupCode.Value, request.Quantity, request.PrintingFormatCode.Value,
                                     If(request.Support Is Nothing, "", request.Support.CompanyCode & ";" & request.Support.Code), request.SerialNumber.Value, result))
-            If request.RTicketsCodes IsNot Nothing Then
-                For Each ticket As Object In CObj(request.RTicketsCodes)
-                    Dim rticket = DirectCast(ticket, GRTicketCode)
+            Dim tickets = TryCast(request.RTicketsCodes, Collections.IEnumerable)
+            If tickets IsNot Nothing Then
+                For Each rticket As GRTicketCode In tickets
                     lines.Add(String.Format(CultureInfo.InvariantCulture, "  ticket {0} {1:yyyy-MM-dd}..{2:yyyy-MM-dd} price={3} units={4} upid={5}",
                                             rticket.TicketCode, rticket.StartValidity, rticket.EndValidity, rticket.Price, rticket.NumberOfUnit, rticket.PermissionUPID))
                 Next
