@@ -11,7 +11,6 @@
 Imports System.Collections.Generic
 Imports System.Globalization
 Imports System.IO
-Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports GBasic
 
