@@ -1,0 +1,55 @@
+Option Strict Off
+Option Explicit On
+
+'''<summary>
+'''Represents a strongly typed in-memory cache of data.
+'''</summary>
+<Global.System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "4.0.0.0")>  _
+Partial Public Class AttributeDataSet
+    Inherits Global.System.Data.DataSet
+
+    Private tableSalesReport As Global.System.Data.DataTable
+
+    Private tablePriceGroup As Global.System.Data.DataTable
+
+    Public Sub New()
+        MyBase.New
+        Me.BeginInit
+        Me.InitClass
+        Me.EndInit
+    End Sub
+
+    Public ReadOnly Property SalesReport() As Global.System.Data.DataTable
+        Get
+            Return Me.tableSalesReport
+        End Get
+    End Property
+
+    Public ReadOnly Property PriceGroup() As Global.System.Data.DataTable
+        Get
+            Return Me.tablePriceGroup
+        End Get
+    End Property
+
+    Private Sub InitClass()
+        Me.DataSetName = "AttributeDataSet"
+        Me.Namespace = "http://tempuri.org/AttributeDataSet.xsd"
+        Me.tableSalesReport = New Global.System.Data.DataTable("SalesReport")
+        Me.tableSalesReport.Columns.Add("CompanyCode", GetType(String))
+        Me.tableSalesReport.Columns.Add("Ticket", GetType(String))
+        Me.tableSalesReport.Columns.Add("PriceGroupCode", GetType(String))
+        Me.tableSalesReport.Columns.Add("Label", GetType(String))
+        Me.tableSalesReport.Columns.Add("Quantity", GetType(Double))
+        Me.tableSalesReport.Columns.Add("UnitPrice", GetType(Double))
+        Me.tableSalesReport.Columns.Add("Amount", GetType(Double))
+        Me.tableSalesReport.Columns.Add("MoreInfoCode", GetType(String))
+        Me.tableSalesReport.Columns.Add("MoreInfoValue", GetType(String))
+        MyBase.Tables.Add(Me.tableSalesReport)
+        Me.tablePriceGroup = New Global.System.Data.DataTable("PriceGroup")
+        Me.tablePriceGroup.Columns.Add("CompanyCode", GetType(String))
+        Me.tablePriceGroup.Columns.Add("Code", GetType(String))
+        Me.tablePriceGroup.Columns.Add("Label", GetType(String))
+        MyBase.Tables.Add(Me.tablePriceGroup)
+    End Sub
+End Class
