@@ -290,11 +290,11 @@ Partial Module HelperModule
 
                 ' The attributes of the operation. Without the sale journal's database provider the
                 ' query fails, and the invoice goes on without them.
-                Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)
-                MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("CompanyCode", GCOM.Code.Value)
-                MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SCashState_InternalRef", GSOAll.SCashState_InternalRef.Value)
-                MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SOperation_InternalRef", GSOAll.InternalRef)
                 Try
+                    Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)
+                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("CompanyCode", GCOM.Code.Value)
+                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SCashState_InternalRef", GSOAll.SCashState_InternalRef.Value)
+                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SOperation_InternalRef", GSOAll.InternalRef)
                     MyCommandAdditionalAttribute.Fill(DataSetCaddy, "AdditionalAttribute")
                 Catch ex As Exception
                 End Try
