@@ -31,13 +31,9 @@ Partial Module HelperModule
         Dim InvoicePreference = GetInvoicePreference(login, GCC, invoiceReport)
         Dim HasFlag = Function(flag As DNP) (InvoicePreference And flag) = flag
 
-        Dim GClientOrder As GGCLient.GClient = Nothing
         Dim GOrder As GGCLient.GOrder = Nothing
         If IsOrder AndAlso Not String.IsNullOrEmpty(transaction.OrderId) Then
             GOrder = GetGOrder(transaction.OrderId)
-            If GOrder IsNot Nothing Then
-                GClientOrder = GetGClient(GOrder.CompanyCode, GOrder.Client_Code)
-            End If
         End If
 
         ' A quote order is titled as a quote.
@@ -91,6 +87,7 @@ Partial Module HelperModule
         ' The addressee, chosen as for the reduced invoice; the comment of the contract customer or
         ' of the attributes goes into OrderInvoice.
         Dim _cComment As String = String.Empty
+        Dim GClientOrder As GGCLient.GClient = Nothing
         If HasFlag(DNP.eDnpShowAddressee) Then
             Dim _cAddresseeData As CashDeskDataSet.AddresseeRow = DataSetCaddy.Addressee.NewAddresseeRow
             If Not GCC Is Nothing And Not HasFlag(DNP.eDnpNoB2CCustomer) Then
