@@ -1,3 +1,5 @@
+Imports Skidata.CashDeskServices
+Imports Skidata.Services
 Imports DNP = GData.GDeclaration.EDeliveryNoteProperties
 
 Partial Module HelperModule

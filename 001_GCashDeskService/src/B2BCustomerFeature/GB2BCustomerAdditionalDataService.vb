@@ -1,3 +1,5 @@
+Imports Skidata.CashDeskServices
+
 Namespace B2BCustomerFeature
   ''' <summary>
   ''' The B2B customer additional data service of the cash desk. The plug-in only registers it; it
