@@ -21,12 +21,18 @@ Namespace GData
         Public TelephonNumber As New GBString
         Public FaxNumber As New GBString
         Public Mail As New GBString
+        Public MailServerName As New GBString
+        Public MailServerPort As Integer = 25
+        Public MailServerLogin As New GBString
+        Public MailServerPwd As New GBString
+        Public MailSSL As New GBBoolean
         Public TaxID As New GBString
         Public LegalStatus As New GBString
         Public ExternRef As New GBString
         Public Logo As Byte()
         Public UseTax As New GBBoolean
         Public WithDongle As New GBBoolean
+        Public AutomaticMoreInfoCancel As New GBBoolean
         ''' <summary>
         ''' The company's own (default) price group.
         ''' </summary>
@@ -204,7 +210,7 @@ Namespace GData
                 Dim tickets As New GCollectionGTicket
                 group.FindProducts(tickets)
                 For Each ticket In tickets
-                    products.Add(ticket)
+                    products.AddOnce(ticket)
                 Next
             Next
             Dim customerLinks = AllBy(Of GCashDeskModelContractCustomer)("CompanyCode", CompanyCode, "CashDeskModel_Code", Code)

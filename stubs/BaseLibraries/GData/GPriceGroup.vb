@@ -62,7 +62,7 @@ Namespace GData
             If productTypes Is Nothing Then productTypes = New GCollectionGProductType
             For Each ticket In TicketsSold()
                 Dim productType As New GProductType
-                If productType.FindBy("CompanyCode", ticket.ProductType_CompanyCode, "Code", ticket.ProductType_Code) Then productTypes.Add(productType)
+                If productType.FindBy("CompanyCode", ticket.ProductType_CompanyCode, "Code", ticket.ProductType_Code) Then productTypes.AddOnce(productType)
             Next
             Return productTypes.Count > 0 OrElse NotFound("Product types of price group " & Code.Value)
         End Function
@@ -74,7 +74,7 @@ Namespace GData
             If units Is Nothing Then units = New GCollectionGUnit
             For Each ticket In TicketsOf(productTypeCompanyCode, productTypeCode)
                 Dim unit As New GUnit
-                If unit.FindBy("CompanyCode", ticket.Unit_CompanyCode, "Code", ticket.Unit_Code) Then units.Add(unit)
+                If unit.FindBy("CompanyCode", ticket.Unit_CompanyCode, "Code", ticket.Unit_Code) Then units.AddOnce(unit)
             Next
             Return units.Count > 0 OrElse NotFound("Units of price group " & Code.Value)
         End Function
@@ -104,7 +104,7 @@ Namespace GData
             For Each ticket In TicketsOf(productTypeCompanyCode, productTypeCode)
                 If ticket.Unit_CompanyCode.Value <> Txt(unitCompanyCode) OrElse ticket.Unit_Code.Value <> Txt(unitCode) OrElse usage < ticket.MinUnit OrElse usage > ticket.MaxUnit Then Continue For
                 Dim customerType As New GCustomerType
-                If customerType.FindBy("CompanyCode", ticket.CustomerType_CompanyCode, "Code", ticket.CustomerType_Code) Then customerTypes.Add(customerType)
+                If customerType.FindBy("CompanyCode", ticket.CustomerType_CompanyCode, "Code", ticket.CustomerType_Code) Then customerTypes.AddOnce(customerType)
             Next
             Return customerTypes.Count > 0 OrElse NotFound("Customer types of price group " & Code.Value)
         End Function

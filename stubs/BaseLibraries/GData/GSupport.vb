@@ -52,9 +52,7 @@ Namespace GData
         Public CompanyCode As New GBString
         Public Support_Code As New GBString
         Public SupportType As SupportTypeEnum
-        Public Printer_LocalCode As String = ""
-        Public Printer_DistantCode As String = ""
-        Public Printer_TypeCode As String = ""
+        Public Printer_Code As String = ""
         Public PaperSource As EPaperSource
         Public MediaType As MediaTypeEnum
 
@@ -83,7 +81,7 @@ Namespace GData
 
         Public ReadOnly Property Printer As GDevice.GPrinter
             Get
-                If _printer Is Nothing Then _printer = MakePrinter(Printer_LocalCode, Printer_DistantCode, Printer_TypeCode)
+                If _printer Is Nothing Then _printer = GPrintSupport.PrinterOf(Printer_Code)
                 Return _printer
             End Get
         End Property
@@ -96,15 +94,13 @@ Namespace GData
         End Property
 
         ''' <summary>
-        ''' A printer of the device library with the codes the store names (its members are set by
-        ''' name: LocalPrinterCode, DistantPrinterCode, PrinterTypeCode).
+        ''' The device library's printer of a local printer code (GDevice.GPrinter.GetPrinter, found
+        ''' by name so that this library builds without the device library's members).
         ''' </summary>
-        Friend Shared Function MakePrinter(ByVal localCode As String, ByVal distantCode As String, ByVal typeCode As String) As GDevice.GPrinter
-            Dim printer As Object = New GDevice.GPrinter
-            printer.LocalPrinterCode = localCode
-            printer.DistantPrinterCode = distantCode
-            printer.PrinterTypeCode = typeCode
-            Return DirectCast(printer, GDevice.GPrinter)
+        Friend Shared Function PrinterOf(ByVal localCode As String) As GDevice.GPrinter
+            Dim getPrinter = GetType(GDevice.GPrinter).GetMethod("GetPrinter", Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            If getPrinter Is Nothing Then Return Nothing
+            Return DirectCast(getPrinter.Invoke(Nothing, New Object() {localCode}), GDevice.GPrinter)
         End Function
 
         ''' <summary>
@@ -144,9 +140,7 @@ Namespace GData
 
         Public Code As String = ""
         Public Type As EReaderType
-        Public Printer_LocalCode As String = ""
-        Public Printer_DistantCode As String = ""
-        Public Printer_TypeCode As String = ""
+        Public Printer_Code As String = ""
         Public ReaderDriver As Object
 
         Private _printer As GDevice.GPrinter
@@ -159,7 +153,7 @@ Namespace GData
 
         Public ReadOnly Property Printer As GDevice.GPrinter
             Get
-                If _printer Is Nothing Then _printer = GPrintSupport.MakePrinter(Printer_LocalCode, Printer_DistantCode, Printer_TypeCode)
+                If _printer Is Nothing Then _printer = GPrintSupport.PrinterOf(Printer_Code)
                 Return _printer
             End Get
         End Property

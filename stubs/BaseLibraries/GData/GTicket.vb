@@ -46,6 +46,7 @@ Namespace GData
         Public CRetrainingType As ERetrainingType
         Public CDuplicate As New GBBoolean
         Public B2CRequired As New GBBoolean
+        Public DepositRequired As New GBBoolean
         Public LinkedCancelable As New GBBoolean
         Public DuplicatePrintingFormat_CompanyCode As New GBString
         Public DuplicatePrintingFormat_Code As New GBString

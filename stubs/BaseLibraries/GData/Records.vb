@@ -89,11 +89,18 @@ Namespace GData
         Private ReadOnly _items As New List(Of T)
         Private ReadOnly _keys As New Dictionary(Of String, T)
 
+        ''' <summary>
+        ''' Adds an item; a record is kept under its id (company;code, with the MinUnit of a ticket)
+        ''' unless a key is given.
+        ''' </summary>
         Public Sub Add(ByVal item As T, Optional ByVal key As String = Nothing)
             If key Is Nothing Then key = KeyOf(item)
-            If key <> "" AndAlso _keys.ContainsKey(key) Then Return
             _items.Add(item)
-            If key <> "" Then _keys(key) = item
+            If key <> "" AndAlso Not _keys.ContainsKey(key) Then _keys(key) = item
+        End Sub
+
+        Friend Sub AddOnce(ByVal item As T)
+            If Not _keys.ContainsKey(KeyOf(item)) Then Add(item)
         End Sub
 
         Private Shared Function KeyOf(ByVal item As T) As String
@@ -101,9 +108,8 @@ Namespace GData
                 Dim ticket = DirectCast(CObj(item), GTicket)
                 Return GGBasic.FormatId(ticket.CompanyCode, ticket.Code, ticket.MinUnit)
             End If
-            Dim code = GGData.MemberText(item, "Code")
-            If code Is Nothing Then Return ""
-            Return GGBasic.FormatId(GGData.MemberText(item, "CompanyCode"), code)
+            If Not TypeOf item Is GDataRecord Then Return ""
+            Return GGBasic.FormatId(GGData.MemberText(item, "CompanyCode"), GGData.MemberText(item, "Code"))
         End Function
 
         Public Function ExistItem(ByVal key As String) As Boolean
