@@ -83,6 +83,10 @@ Namespace GData.GDeclaration
         eDnpNoB2CCustomer = &H200000
     End Enum
 
+    ''' <summary>
+    ''' Month (6) is the type of the calendars of Period more-infos: a query of the callers names it by
+    ''' number.
+    ''' </summary>
     Public Enum ECalendarType
         Base = 0
         SEASON = 1
@@ -90,10 +94,10 @@ Namespace GData.GDeclaration
         PeriodType = 3
         cCLTImmediate = 4
         cCLTMoreInfo = 5
-        MI = 5
         Month = 6
         [Custom] = 7
         CreditCard = 8
+        MI = 9
     End Enum
 
     Public Enum EContractCUType
