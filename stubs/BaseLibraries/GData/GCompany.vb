@@ -1,6 +1,6 @@
 ' Stand-in for the maker's GData library: companies, cash desks and their sale profiles
 ' (GCashDeskModel), cashiers and their rights, payment types, taxes and groups, with the finders
-' GGData offers on them. Also GBasic.GeneralModule, the cashier lookup of the base library.
+' GGData offers on them.
 Imports System.Collections.Generic
 Imports System.Linq
 Imports GBasic
@@ -490,23 +490,5 @@ Namespace GData
         End Function
 
     End Class
-
-End Namespace
-
-Namespace GBasic
-
-    Public Module GeneralModule
-        ''' <summary>
-        ''' The right to open the cash drawer by hand.
-        ''' </summary>
-        Public Const SSManualCashDrawer As String = "SSManualCashDrawer"
-
-        ''' <summary>
-        ''' The cashier of a user id ("company;code"); Nothing, with the error set, when unknown.
-        ''' </summary>
-        Public Function GetGCashier(ByVal userId As String) As GData.GCashier
-            Return GData.GDataProxy.GetCashier(userId)
-        End Function
-    End Module
 
 End Namespace
