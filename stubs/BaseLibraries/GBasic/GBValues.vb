@@ -18,6 +18,13 @@ Namespace GBasic
             Me.Value = If(value Is Nothing OrElse IsDBNull(value), "", CStr(value))
         End Sub
 
+        ''' <summary>
+        ''' The text for a report formula: quotes doubled.
+        ''' </summary>
+        Public Function VBtoCR() As String
+            Return Value.Replace("""", """""")
+        End Function
+
         Public Function VBtoSQL() As String
             Return "'" & Value.Replace("'", "''") & "'"
         End Function
@@ -75,6 +82,10 @@ Namespace GBasic
             Me.Value = If(value Is Nothing OrElse IsDBNull(value), 0D, CDec(value))
         End Sub
 
+        Public Function DoubleIsNull() As Boolean
+            Return Value = 0D
+        End Function
+
         Public Overrides Function ToString() As String
             Return Value.ToString(CultureInfo.InvariantCulture)
         End Function
@@ -117,8 +128,20 @@ Namespace GBasic
             Return Value < other
         End Function
 
+        Public Function IsInfTo(ByVal other As GBDate) As Boolean
+            Return Value < other.Value
+        End Function
+
         Public Function IsSupTo(ByVal other As Date) As Boolean
             Return Value > other
+        End Function
+
+        Public Function IsSupTo(ByVal other As GBDate) As Boolean
+            Return Value > other.Value
+        End Function
+
+        Public Function StartOfDay() As Date
+            Return Value.Date
         End Function
 
         Public Function EndOfDay() As Date
@@ -133,11 +156,11 @@ Namespace GBasic
             Return Value.ToString("g", CultureInfo.CurrentCulture)
         End Function
 
-        Public Function DateVBtoSQL() As String
+        Public Function DateVBtoSQL(Optional ByVal baseType As Object = Nothing) As String
             Return "#" & Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & "#"
         End Function
 
-        Public Function DateTimeVBtoSQL() As String
+        Public Function DateTimeVBtoSQL(Optional ByVal baseType As Object = Nothing) As String
             Return "#" & Value.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "#"
         End Function
 

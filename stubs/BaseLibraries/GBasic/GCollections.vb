@@ -1,5 +1,5 @@
 ' Stand-in for the maker's GBasic library: the keyed collections (GCollectionLong,
-' GCollectionString) and the string helpers UnNullify and Truncate.
+' GCollectionString) and the string helpers UnNullify, Truncate and the id helpers.
 Imports System.Collections.Generic
 Imports System.Runtime.CompilerServices
 
@@ -96,6 +96,28 @@ Namespace GBasic
         Public Function Truncate(ByVal text As String, ByVal length As Integer) As String
             If text Is Nothing OrElse text.Length <= length Then Return text
             Return text.Substring(0, Math.Max(0, length))
+        End Function
+        ''' <summary>
+        ''' The id of a code in the company: GGBasic.FormatId(companyCode, code).
+        ''' </summary>
+        <Extension()>
+        Public Function FormatId(ByVal companyCode As GBString, ByVal code As Object) As String
+            Return GGBasic.FormatId(companyCode, code)
+        End Function
+
+        <Extension()>
+        Public Function FormatId(ByVal companyCode As String, ByVal code As Object) As String
+            Return GGBasic.FormatId(companyCode, code)
+        End Function
+
+        <Extension()>
+        Public Function GetCompanyCodeFromId(ByVal id As String) As GBString
+            Return GGBasic.GetCompanyCodeFromId(id)
+        End Function
+
+        <Extension()>
+        Public Function GetCodeFromId(ByVal id As String) As GBString
+            Return GGBasic.GetCodeFromId(id)
         End Function
     End Module
 

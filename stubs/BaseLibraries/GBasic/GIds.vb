@@ -218,6 +218,12 @@ Namespace GBasic
             Me.Code = code
         End Sub
 
+        Public Sub New(ByVal companyCode As String, ByVal code As String, ByVal usage As Object)
+            Me.CompanyCode = companyCode
+            Me.Code = code
+            Me.Usage = CStr(usage)
+        End Sub
+
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             Dim other = TryCast(obj, GTicketCodeUsage)
             Return other IsNot Nothing AndAlso other.Code = Code AndAlso other.CompanyCode = CompanyCode AndAlso other.Usage = Usage

@@ -25,10 +25,6 @@ Namespace GGCardSystem
     End Class
 
     Public Module GCardSystemModule
-        ''' <summary>
-        ''' The cashier right to open the cash drawer by hand.
-        ''' </summary>
-        Public Const SSManualCashDrawer As String = "SSManualCashDrawer"
     End Module
 
 End Namespace
