@@ -94,13 +94,12 @@ Namespace GData
         End Property
 
         ''' <summary>
-        ''' The device library's printer of a local printer code (GDevice.GPrinter.GetPrinter, found
-        ''' by name so that this library builds without the device library's members).
+        ''' The device library's printer of a local printer code; Nothing when the code is no number.
         ''' </summary>
         Friend Shared Function PrinterOf(ByVal localCode As String) As GDevice.GPrinter
-            Dim getPrinter = GetType(GDevice.GPrinter).GetMethod("GetPrinter", Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
-            If getPrinter Is Nothing Then Return Nothing
-            Return DirectCast(getPrinter.Invoke(Nothing, New Object() {localCode}), GDevice.GPrinter)
+            Dim code As Short
+            If Not Short.TryParse(localCode, code) Then Return Nothing
+            Return GDevice.GPrinter.GetPrinter(code)
         End Function
 
         ''' <summary>
@@ -132,7 +131,7 @@ Namespace GData
 
     ''' <summary>
     ''' A reader (one row a reader code), with the printer it writes with. ReaderDriver is the
-    ''' driver object the device layer attaches to the shared instance of the reader.
+    ''' driver of the card reader (the reader stand-in of GDriverFactory).
     ''' </summary>
     Public Class GReader
         Inherits GDataRecord
@@ -141,7 +140,7 @@ Namespace GData
         Public Code As String = ""
         Public Type As EReaderType
         Public Printer_Code As String = ""
-        Public ReaderDriver As Object
+        Public ReaderDriver As Object = GDriverFactory.GReaderFactory.Reader
 
         Private _printer As GDevice.GPrinter
 
