@@ -1,2 +1,0 @@
-Namespace Skidata
-End Namespace
