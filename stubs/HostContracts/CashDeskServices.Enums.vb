@@ -58,7 +58,7 @@ Namespace Skidata.CashDeskServices
     End Enum
 
     Public Enum TransactionFunctionEnum
-        Cancel
+        Cancel = 1
         ModifyComponent
         Discount
         FinishTransactionQuote
@@ -70,12 +70,13 @@ Namespace Skidata.CashDeskServices
         PRINT_WITHPERMISSION
     End Enum
 
+    <Flags>
     Public Enum ProductCancellationModeEnum
-        PERMISSION_NUMBER
-        Issuing
-        Financial
-        ReplaceAllTickets
-        Quantity
+        Financial = 1
+        Issuing = 2
+        ReplaceAllTickets = 4
+        Quantity = 8
+        PERMISSION_NUMBER = 16
     End Enum
 
     Public Enum ProductOperationTypeEnum
@@ -149,13 +150,14 @@ Namespace Skidata.CashDeskServices
         NotNeeded
     End Enum
 
+    <Flags>
     Public Enum IssuingStatusManagementModeEnum
-        None
-        ToBeManaged
-        Retry
-        MediaRetry
-        Ignore
-        Cancel
+        None = 0
+        ToBeManaged = 1
+        Retry = 2
+        MediaRetry = 4
+        Ignore = 8
+        Cancel = 16
     End Enum
 
     Public Enum IssuingAutomaticModeEnum

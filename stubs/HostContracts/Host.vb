@@ -75,28 +75,43 @@ Namespace Skidata.Resources
             End Using
         End Sub
 
-        ''' <summary>An icon file holding the picture as one 32-bit image.</summary>
+        ''' <summary>An icon file holding the picture at 16, 24, 32 and 48 pixels, as 32-bit images.</summary>
         Friend Shared Function ToIconStream(picture As Bitmap) As Stream
-            Dim w = picture.Width, h = picture.Height
-            Dim maskSize = ((w + 31) \ 32) * 4 * h
+            Dim sizes = {16, 24, 32, 48}
             Dim result As New MemoryStream()
             Dim writer As New BinaryWriter(result)
-            ' file header, then the one directory entry, then the bitmap header
-            writer.Write(0S) : writer.Write(1S) : writer.Write(1S)
-            writer.Write(CByte(w Mod 256)) : writer.Write(CByte(h Mod 256)) : writer.Write(CByte(0)) : writer.Write(CByte(0))
-            writer.Write(1S) : writer.Write(32S) : writer.Write(40 + w * h * 4 + maskSize) : writer.Write(22)
-            writer.Write(40) : writer.Write(w) : writer.Write(h * 2) : writer.Write(1S) : writer.Write(32S)
-            writer.Write(0) : writer.Write(w * h * 4 + maskSize) : writer.Write(0) : writer.Write(0) : writer.Write(0) : writer.Write(0)
-            ' the pixels bottom-up (BGRA), then an empty mask: the alpha channel decides
-            For y = h - 1 To 0 Step -1
-                For x = 0 To w - 1
-                    writer.Write(picture.GetPixel(x, y).ToArgb())
-                Next
+            ' file header and directory: size, no palette, 1 plane, 32 bits, length and offset
+            writer.Write(0S) : writer.Write(1S) : writer.Write(CShort(sizes.Length))
+            Dim offset = 6 + 16 * sizes.Length
+            For Each size In sizes
+                writer.Write(CByte(size)) : writer.Write(CByte(size)) : writer.Write(0S) : writer.Write(1S) : writer.Write(32S)
+                writer.Write(ImageLength(size)) : writer.Write(offset)
+                offset += ImageLength(size)
             Next
-            writer.Write(New Byte(maskSize - 1) {})
+            ' each image: bitmap header, pixels bottom-up (BGRA), an empty mask (the alpha decides)
+            For Each size In sizes
+                Using scaled As New Bitmap(picture, size, size)
+                    writer.Write(40) : writer.Write(size) : writer.Write(size * 2) : writer.Write(1S) : writer.Write(32S)
+                    writer.Write(0) : writer.Write(ImageLength(size) - 40) : writer.Write(0) : writer.Write(0) : writer.Write(0) : writer.Write(0)
+                    For y = size - 1 To 0 Step -1
+                        For x = 0 To size - 1
+                            writer.Write(scaled.GetPixel(x, y).ToArgb())
+                        Next
+                    Next
+                    writer.Write(New Byte(MaskLength(size) - 1) {})
+                End Using
+            Next
             writer.Flush()
             result.Position = 0
             Return result
+        End Function
+
+        Private Shared Function MaskLength(size As Integer) As Integer
+            Return ((size + 31) \ 32) * 4 * size
+        End Function
+
+        Private Shared Function ImageLength(size As Integer) As Integer
+            Return 40 + size * size * 4 + MaskLength(size)
         End Function
     End Class
 

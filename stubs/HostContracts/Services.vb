@@ -429,8 +429,8 @@ Namespace Skidata.Services
     Public Enum ObjectPadAttributeTypeEnum
         NONE = 0
         B2CCustomerObjectPad = 1
+        B2CUSER = 1
         B2CCustomer = 2
-        B2CUSER = 2
     End Enum
 
     Public Enum ObjectPadFunctionEnum
