@@ -200,11 +200,30 @@ Namespace Skidata.Services
         Public Property CharacterCasing As CharacterCasingEnum
     End Class
 
-    Public Class EMailAttributeTypeView
+    Public Class MultilineStringAttributeTypeView
+        Inherits StringAttributeTypeView
+    End Class
+
+    Public Class FormatedStringAttributeTypeView
         Inherits StringAttributeTypeView
 
-        ''' <summary>What an e-mail address looks like.</summary>
-        Public Property Expression As New Regex("^[^@\s;]+@[^@\s;]+\.[^@\s;]+$")
+        ''' <summary>The input mask of the value.</summary>
+        Public Property Format As String
+    End Class
+
+    Public Class RegularStringAttributeTypeView
+        Inherits StringAttributeTypeView
+
+        ''' <summary>What a valid value looks like.</summary>
+        Public Property Expression As Regex
+    End Class
+
+    Public Class EMailAttributeTypeView
+        Inherits RegularStringAttributeTypeView
+
+        Public Sub New()
+            Expression = New Regex("^[^@\s;]+@[^@\s;]+\.[^@\s;]+$")
+        End Sub
     End Class
 
     Public Class NumericAttributeTypeView
