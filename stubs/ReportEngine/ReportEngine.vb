@@ -2,7 +2,8 @@
 ' its data source, parameters, formula fields, text objects, sections and subreports, each made
 ' on first use by name (an index past the known ones makes a new one), and renders them as text:
 ' title, parameters, formulas, text objects, then every table of the data source row by row.
-' PrintToPrinter appends that text to <GLocalPath>\Devices\Printer.txt, ExportToDisk writes it to
+' PrintToPrinter appends that text to Printer.txt in the printers' folder (the devices folder once
+' the device stand-in has started), ExportToDisk writes it to
 ' the file named, and the viewer counts one page per 60 lines of it.
 Imports System.Collections
 Imports System.Collections.Generic
@@ -84,7 +85,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Sub
 
         Public Sub PrintToPrinter(ByVal printerSettings As PrinterSettings, ByVal pageSettings As PageSettings, ByVal reformatReport As Boolean)
-            Dim target = DeviceFile("Printer.txt")
+            Dim target = Path.Combine(PrinterFolder, "Printer.txt")
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             Dim header = String.Format("--- {0:yyyy-MM-dd HH:mm:ss} printer '{1}'", Date.Now, If(printerSettings Is Nothing, "", printerSettings.PrinterName))
             File.AppendAllText(target, header & Environment.NewLine & Render())
@@ -153,14 +154,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Function
 
         ''' <summary>
-        ''' A file of the devices folder, &lt;GLocalPath&gt;\Devices (the program's folder when
-        ''' no local path is set).
+        ''' The folder the printers write to: the program's folder unless the device layer names
+        ''' another when it starts.
         ''' </summary>
-        Friend Shared Function DeviceFile(ByVal fileName As String) As String
-            Dim localPath = New GBasic.GBGlobal().GB.GLocalPath
-            If String.IsNullOrEmpty(localPath) Then localPath = AppDomain.CurrentDomain.BaseDirectory
-            Return Path.Combine(Path.Combine(localPath, "Devices"), fileName)
-        End Function
+        Public Shared Property PrinterFolder As String = AppDomain.CurrentDomain.BaseDirectory
     End Class
 
     Public Class ReportClass

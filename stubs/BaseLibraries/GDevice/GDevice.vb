@@ -171,6 +171,8 @@ Namespace GDevice
 
         Public Function Init() As Boolean
             Directory.CreateDirectory(Path.GetDirectoryName(DeviceFile("Printer")))
+            ' The Windows printers of the reports write beside the other devices.
+            CrystalDecisions.CrystalReports.Engine.ReportDocument.PrinterFolder = Path.GetDirectoryName(DeviceFile("Printer"))
             Return True
         End Function
 
