@@ -1,5 +1,7 @@
 Imports Skidata.CashDeskServices
 Imports Skidata.Services
+Imports Skidata.CRMServices
+Imports Skidata.Internationalization
 Imports DNP = GData.GDeclaration.EDeliveryNoteProperties
 
 Partial Module HelperModule

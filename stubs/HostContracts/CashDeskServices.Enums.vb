@@ -30,6 +30,7 @@ Namespace Skidata.CashDeskServices
         SaleProfileLogin
         UserLogin
         Kiosk
+        Attendant
     End Enum
 
     Public Enum LoginFunctionEnum

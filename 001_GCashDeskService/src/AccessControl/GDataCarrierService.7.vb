@@ -249,7 +249,7 @@ Partial Public Class GDataCarrierService
             Case _cB2CCustomerId
                 Dim customerId As String = DirectCast(attribute.Value, ListItemView).Id
 
-                Dim gCustomer As New GClient
+                Dim gCustomer As New GGCLient.GClient
                 ' An empty id, the "None" item or an unknown client all continue with no customer.
                 ' The B2B list is then built without one.
                 If String.IsNullOrEmpty(customerId) OrElse customerId = _cNoneId OrElse Not GGlobal.MyGClient.FindClient(GGBasic.GetCompanyCodeFromId(customerId), GGBasic.GetCodeFromId(customerId), gCustomer) Then

@@ -5,7 +5,7 @@ Imports System.Globalization
 Namespace GBasic
 
     Public Class GBString
-        Public Value As String = ""
+        Public Property Value As String = ""
 
         Public Sub New()
         End Sub
@@ -39,7 +39,7 @@ Namespace GBasic
     End Class
 
     Public Class GBBoolean
-        Public Value As Boolean
+        Public Property Value As Boolean
 
         Public Sub New()
         End Sub
@@ -54,7 +54,7 @@ Namespace GBasic
     End Class
 
     Public Class GBInteger
-        Public Value As Short
+        Public Property Value As Short
 
         Public Sub New()
         End Sub
@@ -69,7 +69,7 @@ Namespace GBasic
     End Class
 
     Public Class GBDouble
-        Public Value As Decimal
+        Public Property Value As Decimal
 
         Public Sub New()
         End Sub
@@ -95,7 +95,7 @@ Namespace GBasic
     ''' A date that may be null: the null date is Date.MinValue.
     ''' </summary>
     Public Class GBDate
-        Public Value As Date
+        Public Property Value As Date
 
         Public Sub New()
         End Sub
@@ -178,9 +178,14 @@ Namespace GBasic
             Return Value.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
         End Function
 
-        Public Sub ParseStringRevDB(ByVal text As String)
-            Value = Date.ParseExact(text, {"yyyyMMdd", "yyyyMMddHHmmss", "yyyyMMddHHmmssfff"}, CultureInfo.InvariantCulture, DateTimeStyles.None)
-        End Sub
+        ''' <summary>
+        ''' A date written in the database's reversed form; the null date when the text is none.
+        ''' </summary>
+        Public Shared Function ParseStringRevDB(ByVal text As String) As Date
+            Dim result As Date
+            If Date.TryParseExact(text, {"yyyyMMdd", "yyyyMMddHHmmss", "yyyyMMddHHmmssfff"}, CultureInfo.InvariantCulture, DateTimeStyles.None, result) Then Return result
+            Return Date.MinValue
+        End Function
 
         Public Overrides Function ToString() As String
             Return Value.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)

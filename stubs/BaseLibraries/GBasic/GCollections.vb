@@ -1,6 +1,7 @@
 ' Stand-in for the maker's GBasic library: the keyed collections (GCollectionLong,
 ' GCollectionString) and the string helpers UnNullify, Truncate and the id helpers.
 Imports System.Collections.Generic
+Imports System.Linq
 Imports System.Runtime.CompilerServices
 
 Namespace GBasic
@@ -98,16 +99,17 @@ Namespace GBasic
             Return text.Substring(0, Math.Max(0, length))
         End Function
         ''' <summary>
-        ''' The id of a code in the company: GGBasic.FormatId(companyCode, code).
+        ''' The id of a code in the company: GGBasic.FormatId(companyCode, parts...). Files that import
+        ''' GBasic reach GGBasic.FormatId through these as well, with any number of parts.
         ''' </summary>
         <Extension()>
-        Public Function FormatId(ByVal companyCode As GBString, ByVal code As Object) As String
-            Return GGBasic.FormatId(companyCode, code)
+        Public Function FormatId(ByVal companyCode As GBString, ByVal ParamArray parts() As Object) As String
+            Return GGBasic.FormatId(New Object() {companyCode}.Concat(parts).ToArray())
         End Function
 
         <Extension()>
-        Public Function FormatId(ByVal companyCode As String, ByVal code As Object) As String
-            Return GGBasic.FormatId(companyCode, code)
+        Public Function FormatId(ByVal companyCode As String, ByVal ParamArray parts() As Object) As String
+            Return GGBasic.FormatId(New Object() {companyCode}.Concat(parts).ToArray())
         End Function
 
         <Extension()>

@@ -1,8 +1,15 @@
 ' Stand-in for the maker's GBasic library: its enums.
 
 Namespace GBasic
+    ''' <summary>
+    ''' The message domains of the cash-desk service's message texts.
+    ''' </summary>
     Public Enum MsgSectionEnum
-        Gcashdeskservice
+        Gcashdeskservice = 1
+    End Enum
+
+    Public Enum EMessageCategory
+        Service = 2
     End Enum
 End Namespace
 

@@ -220,8 +220,8 @@ Namespace GBasic
                     wrapper = Activator.CreateInstance(type)
                     If TypeOf member Is FieldInfo Then DirectCast(member, FieldInfo).SetValue(Me, wrapper) Else DirectCast(member, PropertyInfo).SetValue(Me, wrapper, Nothing)
                 End If
-                Dim valueField = type.GetField("Value")
-                valueField.SetValue(wrapper, GStore.FromText(text, valueField.FieldType))
+                Dim valueProperty = type.GetProperty("Value")
+                valueProperty.SetValue(wrapper, GStore.FromText(text, valueProperty.PropertyType), Nothing)
             ElseIf TypeOf member Is FieldInfo Then
                 DirectCast(member, FieldInfo).SetValue(Me, GStore.FromText(text, type))
             ElseIf DirectCast(member, PropertyInfo).CanWrite Then

@@ -207,6 +207,13 @@ Namespace GData.GDeclaration
         [TEXT] = 1
     End Enum
 
+    ''' <summary>
+    ''' The domains of GData's own texts (MMessage): the language names are numbered as EListLanguage.
+    ''' </summary>
+    Public Enum LocalizationMsgDomainEnum
+        Language = 2
+    End Enum
+
     Public Enum ETextCode
         STR_FILTERS_BY = 1
         STR_VALUE_BY = 2
