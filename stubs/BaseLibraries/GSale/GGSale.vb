@@ -354,7 +354,9 @@ Namespace GSale
             For Each main In mains
                 Dim links As List(Of GSOperation) = Nothing
                 main.FindAllSOperationsLinkTicket(links, False)
-                links.ForEach(AddressOf operations.Add)
+                For Each link In links
+                    operations.Add(link)
+                Next
             Next
             Return operations.Count > 0
         End Function

@@ -576,8 +576,17 @@ Namespace GSale
 
         Private ReadOnly _items As New List(Of GSOperation)
 
-        Public Sub Add(ByVal operation As GSOperation)
-            _items.Add(operation)
+        ''' <summary>
+        ''' Adds at the end, or before or after the item at a position (from 1), as a VB collection.
+        ''' </summary>
+        Public Sub Add(ByVal operation As GSOperation, Optional ByVal key As String = Nothing, Optional ByVal before As Object = Nothing, Optional ByVal after As Object = Nothing)
+            If before IsNot Nothing Then
+                _items.Insert(CInt(before) - 1, operation)
+            ElseIf after IsNot Nothing Then
+                _items.Insert(CInt(after), operation)
+            Else
+                _items.Add(operation)
+            End If
         End Sub
 
         Public ReadOnly Property Count As Integer
