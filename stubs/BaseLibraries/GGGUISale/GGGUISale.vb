@@ -224,14 +224,14 @@ Namespace GGGUISale
         End Function
 
         ''' <summary>
-        ''' The ticket number a new shift of the cash desk starts at: after the last one given.
+        ''' The ticket number a new shift of the cash desk starts at: after the last one its
+        ''' shifts gave (1 for its first shift).
         ''' </summary>
         Public Shared Function FindNumFirstTicket(ByVal companyCode As GBString, ByVal userCode As GBString, ByVal cashDeskModelCode As GBString, ByVal cashDeskCode As GBString, ByRef numFirstTicket As Integer) As Boolean
             Dim last = 0
             For Each control In Controls("CompanyCode", companyCode, "CashDeskCode", cashDeskCode)
                 last = Math.Max(last, control.NumLastTicket)
             Next
-            If last = 0 Then Return False
             numFirstTicket = last + 1
             Return True
         End Function
