@@ -1943,14 +1943,14 @@ Public Class GIssuingService
             End If
         Next
 
-        Dim linksope As List(Of GSale.GSOperation) = New List(Of GSale.GSOperation)
+        Dim linkSOpes As List(Of GSale.GSOperation) = New List(Of GSale.GSOperation)
         ' Link tickets are added for sales and for refunded cancellations of retraining type
         ' Cancel.
         If (SOpe.OperationType = GSale.GDeclaration.EOperation.SALE) _
             OrElse (SOpe.OperationType = GSale.GDeclaration.EOperation.CANCEL_WITH_REFUND AndAlso MyGData.TicketToEdit.CRetrainingType = GData.GDeclaration.ERetrainingType.Cancel) Then
             'Linkticket
-            SOpe.FindAllSOperationsLinkTicket(linksope, False)
-            For Each LinkSOpe In linksope
+            SOpe.FindAllSOperationsLinkTicket(linkSOpes, False)
+            For Each LinkSOpe In linkSOpes
                 ' Each main ticket carries LinkQuantity link tickets until the link quantity
                 ' is used up. Quantity 4 with LinkQuantity 2 gives links for main orders 1 and
                 ' 2 only.
@@ -2003,9 +2003,9 @@ Public Class GIssuingService
         End If
 
         'LinkCaution
-        linksope = New List(Of GSale.GSOperation)
-        SOpe.FindAllSOperationsLinkCaution(linksope)
-        For Each LinkSOpe In linksope
+        linkSOpes = New List(Of GSale.GSOperation)
+        SOpe.FindAllSOperationsLinkCaution(linkSOpes)
+        For Each LinkSOpe In linkSOpes
             Dim FirstOrder_ As Integer
             ' FirstOrder_ is the main order at which the caution's tickets start. A caution
             ' without a ticket number starts at order 1.

@@ -152,6 +152,10 @@ Namespace GBasic
             Return Value.ToString("d", CultureInfo.CurrentCulture)
         End Function
 
+        Public Function DateTimeFormatString() As String
+            Return Value.ToString("g", CultureInfo.CurrentCulture)
+        End Function
+
         Public Function FormatString() As String
             Return Value.ToString("g", CultureInfo.CurrentCulture)
         End Function

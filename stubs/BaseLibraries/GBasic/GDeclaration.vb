@@ -8,9 +8,6 @@ Namespace GBasic
         Gcashdeskservice = 1
     End Enum
 
-    Public Enum EMessageCategory
-        Service = 2
-    End Enum
 End Namespace
 
 Namespace GBasic.GDeclaration

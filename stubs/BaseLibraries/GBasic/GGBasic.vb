@@ -22,6 +22,13 @@ Namespace GBasic
 
     Partial Public Class GGBasic
 
+        ''' <summary>
+        ''' A message domain of the cash-desk service's texts (besides MsgSectionEnum).
+        ''' </summary>
+        Public Enum EMessageCategory
+            Service = 2
+        End Enum
+
         Public Enum EInitMessages
             EMessageInitFailed = 1
             EInitFailed = 2

@@ -215,8 +215,9 @@ Namespace GBasic
         Private Sub SetMember(ByVal member As MemberInfo, ByVal text As String)
             Dim type = MemberType(member)
             If IsWrapper(type) Then
+                ' A new wrapper each time: callers may have handed this record's wrapper to another.
                 Dim wrapper = GetMember(member)
-                If wrapper Is Nothing Then
+                If wrapper Is Nothing OrElse TypeOf member Is FieldInfo OrElse DirectCast(member, PropertyInfo).CanWrite Then
                     wrapper = Activator.CreateInstance(type)
                     If TypeOf member Is FieldInfo Then DirectCast(member, FieldInfo).SetValue(Me, wrapper) Else DirectCast(member, PropertyInfo).SetValue(Me, wrapper, Nothing)
                 End If

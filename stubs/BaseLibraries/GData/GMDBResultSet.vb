@@ -147,7 +147,7 @@ Namespace GData
             Dim field = If(recordType Is Nothing, Nothing, recordType.GetField(column, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase))
             If field Is Nothing Then Return text
             Dim type = field.FieldType
-            If type.Namespace = "GBasic" AndAlso type.GetField("Value") IsNot Nothing Then type = type.GetField("Value").FieldType
+            If type.Namespace = "GBasic" AndAlso type.GetProperty("Value") IsNot Nothing Then type = type.GetProperty("Value").PropertyType
             Dim value = GStore.FromText(text, type)
             If type.IsEnum OrElse (type.IsPrimitive AndAlso type IsNot GetType(Boolean)) Then Return System.Convert.ToDecimal(value)
             Return value

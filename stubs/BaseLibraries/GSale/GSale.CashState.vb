@@ -266,8 +266,8 @@ Namespace GSale
                     Dim field = GetType(GSOperation).GetField(column.ColumnName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
                     If field Is Nothing Then Continue For
                     Dim value = field.GetValue(header)
-                    Dim valueField = value?.GetType().GetField("Value")
-                    If valueField IsNot Nothing Then value = valueField.GetValue(value)
+                    Dim valueProperty = value?.GetType().GetProperty("Value")
+                    If valueProperty IsNot Nothing AndAlso value.GetType().Namespace = "GBasic" Then value = valueProperty.GetValue(value, Nothing)
                     If value IsNot Nothing Then row(column) = Convert.ChangeType(value, column.DataType, Globalization.CultureInfo.InvariantCulture)
                 Next
                 table.Rows.Add(row)

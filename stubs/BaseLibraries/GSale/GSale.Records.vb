@@ -168,10 +168,10 @@ Namespace GSale
             Dim result As New GSOperation
             For Each field In GetType(GSOperation).GetFields()
                 Dim value = field.GetValue(Me)
-                Dim inner = value?.GetType().GetField("Value")
-                If inner IsNot Nothing Then
+                Dim inner = value?.GetType().GetProperty("Value")
+                If inner IsNot Nothing AndAlso value.GetType().Namespace = "GBasic" Then
                     Dim wrapper = Activator.CreateInstance(value.GetType())
-                    inner.SetValue(wrapper, inner.GetValue(value))
+                    inner.SetValue(wrapper, inner.GetValue(value, Nothing), Nothing)
                     value = wrapper
                 End If
                 field.SetValue(result, value)
@@ -522,6 +522,7 @@ Namespace GSale
 
         Public Enum SErrorSource
             ssrSale = 1
+            Sale = 1
             Cancel = 2
             Abort = 3
             FROM_OPERATION = 4
