@@ -12,7 +12,7 @@ namespace GWSDTAService {
 
   using GDta.GDTAPersist;
 
-  using GlobalModule;
+  using static GlobalModule;
 
   /// <summary>
   /// Process-wide state lives here: contact counters, transaction locks and session ids. It is not

@@ -5,7 +5,12 @@ using GBasic;
 using GDta;
 using GDta.GDTAPersist;
 using GWSDTACommon;
-using static GDta.GDeclaration;
+using GDta.GDeclaration;
+using ConsumptionIdentifier = GDta.GDTAPersist.ConsumptionIdentifier;
+using GConfig = GDta.GConfig;
+using Order = GDta.GDTAPersist.Order;
+using OrderItem = GDta.GDTAPersist.OrderItem;
+using TicketItem = GDta.GDTAPersist.TicketItem;
 
 namespace GWSDTAService
 {

@@ -38,7 +38,7 @@ namespace GWSDTAService370
 
                     if (!config370.WebCashDesks.Any())
                     {
-                        logger.Trace(GWSDTAService.LogLevel.Warn,
+                        logger.Trace(GWSDTAService.LogLevel.Warning,
                             $"Application_Start: [370] No webCashDesk found (CompanyCode={config.CompanyCode})");
                         // Problems are logged per configuration and the loop keeps going, so every
                         // bad entry is reported rather than just the first.
@@ -49,7 +49,7 @@ namespace GWSDTAService370
                     // passes; only empty or malformed text is rejected.
                     if (string.IsNullOrEmpty(config370.Url) || !Uri.IsWellFormedUriString(config370.Url, UriKind.RelativeOrAbsolute))
                     {
-                        logger.Trace(GWSDTAService.LogLevel.Warn,
+                        logger.Trace(GWSDTAService.LogLevel.Warning,
                             $"Application_Start: [370] Invalid URL (CompanyCode={config.CompanyCode}, URL='{config370.Url}')");
                         invalidConfig = true;
                     }

@@ -2,6 +2,7 @@ using GDta.GDeclaration;
 using GDta.GDTAPersist;
 using System;
 using System.Linq;
+using GWSDTAService;
 
 namespace GWSDTAService370
 {
@@ -33,7 +34,7 @@ namespace GWSDTAService370
 
             // The search is logged before the missing-result check, so failed lookups are traced
             // as well.
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", $"{info.CompanyCode}-{info.ContractorId}-{info.CashDeskNumber:00}").ToString());
@@ -55,7 +56,7 @@ namespace GWSDTAService370
             if (result != null)
                 traceInfo.Append($"clientId='{result.ClientID}'");
 
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", companyCode).ToString());
@@ -79,7 +80,7 @@ namespace GWSDTAService370
             if (result != null)
                 traceInfo.Append($"clientId='{result.ClientID}'");
 
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", $"{companyCode}-{ticketSellerId}").ToString());

@@ -1,0 +1,4 @@
+using System.Runtime.CompilerServices;
+
+[assembly: InternalsVisibleTo("GWSDTAService370")]
+[assembly: InternalsVisibleTo("GWSDTAService.Tests")]
