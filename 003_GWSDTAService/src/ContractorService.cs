@@ -548,7 +548,6 @@ namespace GWSDTAService
 
             if (errors.Length != 0)
             {
-                this.Session.Flow.TraceToVendorFlow(requestId, errors);
                 foreach (IdentificationError error in errors)
                 {
                     this.Session.Logger.Trace(LogLevel.Error, new MessageBuilder("Blocking failed"
@@ -599,7 +598,6 @@ namespace GWSDTAService
 
             if (errors.Length != 0)
             {
-                this.Session.Flow.TraceToVendorFlow(requestId, errors);
                 foreach (PermissionError error in errors)
                 {
                     this.Session.Logger.Trace(LogLevel.Error, new MessageBuilder("Blocking failed"
@@ -1688,6 +1686,10 @@ namespace GWSDTAService
             // main cancellation from being persisted.
             CancelSubItems(originalOrderItem, (int)itemIdentifier.Quantity);
 
+            // From here on the item's Quantity is the cancelled amount: the cancellation item and
+            // UpdateOriginalCancelationData read it.
+            originalOrderItem.Quantity = (int)itemIdentifier.Quantity;
+
             PersistCancelation(originalOrder, originalOrderItem);
 
             return null;
@@ -1718,10 +1720,6 @@ namespace GWSDTAService
                 return false;
             }
 
-            // On success the item's Quantity is overwritten with the quantity being cancelled.
-            // CancelSubItems and UpdateOriginalCancelationData then read this cancelled amount,
-            // not the booked amount, so this assignment must stay before those calls.
-            orderItem.Quantity = canceledQuantity;
             return true;
         }
 
@@ -1943,7 +1941,7 @@ namespace GWSDTAService
                 {
                     this.Session.Logger.Trace(LogLevel.Warning, new MessageBuilder("TicketItem is already canceled", ticket.Id));
                 }
-                else if (ticket.IntegrationStatus == EIntegrationStatus.ECanceled)
+                else if (ticket.IntegrationStatus == EIntegrationStatus.EProduced)
                 {
                     errors.Add(GetRejectedCancelation(ticket, GetErrorInfo(ErrorCodeEnum.TicketItemAlreadyProduced)));
                     this.Session.Logger.Trace(LogLevel.Warning, new MessageBuilder("TicketItem is already produced (Gescom)", ticket.Id));
@@ -2036,8 +2034,8 @@ namespace GWSDTAService
             foreach (AbstractOrderItem subItem in mainItem.OrderItems)
             {
                 // The per-unit ratio of sub-item to main item is rounded to a whole number and
-                // scaled by the cancelled quantity. mainItem.Quantity is read as it stands at this
-                // point, which for an order item is the value already set by CancelOrderItem.
+                // scaled by the cancelled quantity. mainItem.Quantity is still the booked quantity
+                // here.
                 int quantity = canceledQuantity * (int)(Math.Round((decimal)subItem.Quantity / mainItem.Quantity));
 
                 OrderItem orderItem = subItem as OrderItem;
@@ -2047,6 +2045,8 @@ namespace GWSDTAService
                     CancelationError error = null;
                     if (!CancelOrderItem(orderItem, quantity, ref error))
                         errors.Add(error);
+                    else
+                        orderItem.Quantity = quantity;
                 }
                 else if (subItem is TicketOrderItem)
                 {
@@ -2150,8 +2150,8 @@ namespace GWSDTAService
             OrderItem orderItem = originalOrderItem as OrderItem;
             if (orderItem != null)
             {
-                // The quantity written here is the item's Quantity, which CancelOrderItem has set
-                // to the cancelled amount.
+                // The quantity written here is the item's Quantity, which CancelItem and
+                // CancelSubItems have set to the cancelled amount.
                 if (!this.Session.Database.UpdateOrderItemCancelationData(this.Session.Partner, orderItem.Id, orderItem.Quantity, false))
                     return false;
             }
@@ -2483,7 +2483,6 @@ namespace GWSDTAService
 
             if (errors.Length != 0)
             {
-                this.Session.Flow.TraceToVendorFlow(requestId, errors);
                 foreach (IdentificationError error in errors)
                 {
                     this.Session.Logger.Trace(LogLevel.Error, new MessageBuilder("Unblocking failed"
@@ -2532,7 +2531,6 @@ namespace GWSDTAService
 
             if (errors.Length != 0)
             {
-                this.Session.Flow.TraceToVendorFlow(requestId, errors);
                 foreach (PermissionError error in errors)
                 {
                     this.Session.Logger.Trace(LogLevel.Error, new MessageBuilder("Unblocking failed"

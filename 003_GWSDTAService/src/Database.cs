@@ -7,7 +7,6 @@ using GDta.GDTAPersist;
 using GWSDTACommon;
 using GDta.GDeclaration;
 using ConsumptionIdentifier = GDta.GDTAPersist.ConsumptionIdentifier;
-using GConfig = GDta.GConfig;
 using Order = GDta.GDTAPersist.Order;
 using OrderItem = GDta.GDTAPersist.OrderItem;
 using TicketItem = GDta.GDTAPersist.TicketItem;
@@ -56,13 +55,13 @@ namespace GWSDTAService
         /// added in finally, so a log entry is written on success and on exception alike, and the
         /// original exception still reaches the caller.
         /// </summary>
-        public IEnumerable<GConfig> GetAllConfigs()
+        public IEnumerable<Config> GetAllConfigs()
         {
             MessageBuilder messageBuilder = new MessageBuilder("Database: Search all configs");
             Stopwatch sw = Stopwatch.StartNew();
             try
             {
-                List<GConfig> configs = GGDta.GetAllConfigs(_mdb);
+                List<Config> configs = GGDta.GetAllConfigs(_mdb).ConvertAll(c => Config.Retrieve(c.CompanyCode.Value, _mdb));
                 messageBuilder.AppendSearchResult(configs);
 
                 return configs;
@@ -370,7 +369,7 @@ namespace GWSDTAService
             try
             {
                 string version = GGDta.GetVersion(_mdb);
-                messageBuilder.AppendSearchResult(version);
+                messageBuilder.AppendSearchResult((object)version);
 
                 return version;
             }
@@ -501,7 +500,7 @@ namespace GWSDTAService
                 // The null-conditional returns null when no catalog data row matches the four
                 // partner and contract codes. Callers get null rather than an exception.
                 string catalogData = CatalogData.Find(catalog.PartnerCompanyCode, catalog.PartnerCode, catalog.ContractCompanyCode, catalog.ContractCode, _mdb)?.Xml;
-                messageBuilder.AppendSearchResult(catalogData);
+                messageBuilder.AppendSearchResult((object)catalogData);
 
                 return catalogData;
             }
@@ -525,7 +524,7 @@ namespace GWSDTAService
             {
                 // As with catalog data, null is returned when nothing matches the four codes.
                 string contractorData = ContractorData.Find(catalog.PartnerCompanyCode, catalog.PartnerCode, catalog.ContractCompanyCode, catalog.ContractCode, _mdb)?.Xml;
-                messageBuilder.AppendSearchResult(contractorData);
+                messageBuilder.AppendSearchResult((object)contractorData);
 
                 return contractorData;
             }

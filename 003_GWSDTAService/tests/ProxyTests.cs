@@ -40,17 +40,10 @@ namespace GWSDTAService.Tests {
       Assert.Equal(new[] { "Info Application_Start: [370] System initialized" }, logger.Lines);
     }
 
-    private class WebArchivProxy : StoreProxy, IApplicationProxy {
-      public new Config GetConfig(string companyCode) {
-        var config = Config.Retrieve(companyCode, null);
-        if (config != null) config.ACType = EControlType.ECT_WebArchiv;
-        return config;
-      }
-    }
-
     [Fact]
     public void SessionProxyFindsTheWebCashDeskOfEachLookup() {
-      var appProxy = new WebArchivProxy();
+      // The config Start accepts (eAC_370) is the one the lookups use.
+      var appProxy = new ApplicationProxy(new[] { Config.Retrieve("1", null) });
       var session = NewSession(appProxy);
       session.Open(EContractorService.EBookOrders, Header());
       var proxy = new SessionProxy(session, appProxy);

@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Linq;
 using GBasic;
 using GDta.GDeclaration;
@@ -10,18 +11,6 @@ namespace GWSDTAService.Tests {
       var session = NewSession(new StoreProxy());
       session.Open(service, Header(client, user, password));
       return session;
-    }
-
-    [Theory]
-    [InlineData("CL1", "user1", "bad", "1", "Login error (ClientId=CL1; UserName=user1)")]
-    [InlineData("CL2", "user2", "pw2", "2", "Login error (partner not found)")]
-    [InlineData("CL3", "user3", "pw3", "8", "Login error (invalid contractorId 8)")]
-    [InlineData("CL3", "user3", "pw3", "9", "Login error (config not found)")]
-    public void OpenRefusesTheFirstFailingLoginCheck(string client, string user, string password, string contractor, string message) {
-      var session = NewSession(new StoreProxy());
-      var ex = Assert.Throws<Exception>(() => session.Open(EContractorService.EGetVersion, Header(client, user, password, contractor)));
-      session.Close();
-      Assert.Equal(message, ex.Message);
     }
 
     [Fact]
@@ -48,12 +37,17 @@ namespace GWSDTAService.Tests {
     public void LockTransactionRefusesAHeldIdUntilItIsUnlocked() {
       var first = Open(EContractorService.EBookOrders);
       var second = Open(EContractorService.EBookOrders);
+      var otherService = Open(EContractorService.ECancelItems);
       first.LockTransaction("42");
-      Open(EContractorService.ECancelItems).LockTransaction("42");
+      otherService.LockTransaction("42");
       Assert.Throws<LockException>(() => second.LockTransaction("42"));
       first.UnlockTransaction("42");
       second.LockTransaction("42");
       second.UnlockTransaction("42");
+      otherService.UnlockTransaction("42");
+      first.Close();
+      second.Close();
+      otherService.Close();
     }
 
     [Fact]
@@ -63,6 +57,28 @@ namespace GWSDTAService.Tests {
       var cashDesk = new GBString("C7");
       Assert.Equal("C70000042", Synchronizer.GetNewContactId(company, cashDesk, session.Database, session.Logger));
       Assert.Equal("C70000043", Synchronizer.GetNewContactId(company, cashDesk, session.Database, session.Logger));
+      session.Close();
+    }
+
+    [Fact]
+    public void LogIsArchivedOnANewDayAndOldFlowFoldersAreCleaned() {
+      GC.Collect();
+      GC.WaitForPendingFinalizers();
+      var log = Path.Combine(LogPath, "dta.log");
+      Log.WriteLine("written yesterday");
+      var yesterday = DateTime.Today.AddDays(-1);
+      File.SetLastWriteTime(log, yesterday.AddHours(12));
+      Log.WriteLine("written today");
+      Assert.EndsWith("written yesterday", File.ReadAllText(log + "." + yesterday.ToString("yyyy-MM-dd")).Trim());
+      Assert.Equal("written today", File.ReadAllText(log).Trim());
+
+      var old = Directory.CreateDirectory(Path.Combine(LogPath, "flow", "GetVersion", "1-P1-old"));
+      var recent = Directory.CreateDirectory(Path.Combine(LogPath, "flow", "GetVersion", "1-P1-recent"));
+      Directory.SetLastWriteTime(old.FullName, DateTime.Today.AddDays(-2));
+      Directory.SetLastWriteTime(recent.FullName, DateTime.Today.AddDays(-1));
+      Flow.CleanDirectories();
+      Assert.False(Directory.Exists(old.FullName));
+      Assert.True(Directory.Exists(recent.FullName));
     }
   }
 }

@@ -28,7 +28,8 @@ namespace GWSDTAService.Tests {
       var dir = Path.Combine(LogPath, "data-" + Guid.NewGuid().ToString("N"));
       Directory.CreateDirectory(dir);
       DataPath = Path.Combine(dir, "GDta.xml");
-      File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "GDta.xml"), DataPath);
+      // Each test talks to a 370 system of its own: the stand-in keeps one per address.
+      File.WriteAllText(DataPath, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "GDta.xml")).Replace("/ac370", "/ac370-" + Guid.NewGuid()));
       File.WriteAllText(Path.Combine(dir, "G7.ini"), "[Paths]\nGLocalPath=local\n[Data]\nGDta=GDta.xml\n");
       Environment.SetEnvironmentVariable("G7INI", Path.Combine(dir, "G7.ini"));
       Assert.True(new GBGlobal().GB.Init(true));

@@ -91,10 +91,10 @@ namespace GWSDTAService370
         private WebCashDesk370 GetWebCashDesk(string companyCode, Func<WebCashDesk370, bool> predicate)
         {
             Config config = _appProxy.GetConfig(companyCode);
-            // A missing config, a non web-archive type, or a config not exactly of type Config370
+            // A missing config, a type other than eAC_370, or a config not exactly of type Config370
             // (a subclass also fails) yields null, which the public overloads turn into a "not
             // found" exception.
-            if (config?.ACType != EControlType.ECT_WebArchiv
+            if (config?.ACType != EControlType.eAC_370
                 || config.GetType() != typeof(Config370))
                 return null;
 

@@ -165,9 +165,16 @@ namespace GWSDTACommon {
     Ticket,
   }
 
+  public enum CurrencyCodeEnum {
+    EUR,
+    CHF,
+    GBP,
+    USD,
+  }
+
   public class Price {
     public decimal Amount;
-    public string CurrencyCode;
+    public CurrencyCodeEnum CurrencyCode;
   }
 
   [XmlInclude(typeof(TicketOrderItem)), XmlInclude(typeof(PackageOrderItem))]
@@ -232,7 +239,7 @@ namespace GWSDTACommon {
     public string AdditionalLastName;
     public GenderTypeEnum Gender;
     [XmlIgnore] public bool GenderSpecified;
-    public string Nationality;
+    public CountryCodeEnum Nationality;
     public bool AcceptsMailing;
     public DateTime BirthDate;
     [XmlIgnore] public bool BirthDateSpecified;
@@ -261,7 +268,17 @@ namespace GWSDTACommon {
     public string City;
     public string ZipCode;
     public string RegionName;
-    public string CountryCode;
+    public CountryCodeEnum CountryCode;
+  }
+
+  public enum CountryCodeEnum {
+    AT,
+    CH,
+    DE,
+    FR,
+    GB,
+    IT,
+    US,
   }
 
   public class ContactAttribute {

@@ -32,7 +32,6 @@ Namespace GDta.GDeclaration
 
     Public Enum EControlType
         ECT_None
-        ECT_WebArchiv
         eAC_370
     End Enum
 

@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="GWSDTAService370.ContractorWebService, GWSDTAService370" %>

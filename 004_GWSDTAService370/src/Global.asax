@@ -1,0 +1,1 @@
+<%@ Application Inherits="GWSDTAService370.Global" Language="C#" %>
