@@ -2,6 +2,7 @@ using GDta.GDeclaration;
 using GDta.GDTAPersist;
 using System;
 using System.Linq;
+using GWSDTAService;
 
 namespace GWSDTAService370
 {
@@ -33,7 +34,7 @@ namespace GWSDTAService370
 
             // The search is logged before the missing-result check, so failed lookups are traced
             // as well.
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", $"{info.CompanyCode}-{info.ContractorId}-{info.CashDeskNumber:00}").ToString());
@@ -55,7 +56,7 @@ namespace GWSDTAService370
             if (result != null)
                 traceInfo.Append($"clientId='{result.ClientID}'");
 
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", companyCode).ToString());
@@ -79,7 +80,7 @@ namespace GWSDTAService370
             if (result != null)
                 traceInfo.Append($"clientId='{result.ClientID}'");
 
-            _session.Logger.Trace(GWSDTAService.LogLevel.INFO, traceInfo);
+            _session.Logger.Trace(GWSDTAService.LogLevel.Info, traceInfo);
 
             if (result == null)
                 throw new Exception(new GWSDTAService.MessageBuilder("WebCashDesk not found", $"{companyCode}-{ticketSellerId}").ToString());
@@ -90,10 +91,10 @@ namespace GWSDTAService370
         private WebCashDesk370 GetWebCashDesk(string companyCode, Func<WebCashDesk370, bool> predicate)
         {
             Config config = _appProxy.GetConfig(companyCode);
-            // A missing config, a non web-archive type, or a config not exactly of type Config370
+            // A missing config, a type other than eAC_370, or a config not exactly of type Config370
             // (a subclass also fails) yields null, which the public overloads turn into a "not
             // found" exception.
-            if (config?.ACType != EControlType.ECT_WebArchiv
+            if (config?.ACType != EControlType.eAC_370
                 || config.GetType() != typeof(Config370))
                 return null;
 
