@@ -140,6 +140,10 @@ Namespace GBasic
             Return Value > other.Value
         End Function
 
+        Public Function IsEgalTo(ByVal other As GBDate) As Boolean
+            Return other IsNot Nothing AndAlso Value = other.Value
+        End Function
+
         Public Function StartOfDay() As Date
             Return Value.Date
         End Function

@@ -164,7 +164,7 @@ Namespace GBasic
             End Get
         End Property
 
-        Protected ReadOnly Property Store As GStore
+        Protected ReadOnly Property DataStore As GStore
             Get
                 Return GStore.Get(StoreName)
             End Get
@@ -255,7 +255,7 @@ Namespace GBasic
             For Each member In Members(Me.GetType())
                 names.Add(member.Name)
             Next
-            Return Store.Table(TableName, names.ToArray())
+            Return DataStore.Table(TableName, names.ToArray())
         End Function
 
         ''' <summary>
@@ -264,7 +264,7 @@ Namespace GBasic
         ''' </summary>
         Protected Function StoreRows(ParamArray criteria() As Object) As List(Of DataRow)
             Dim result As New List(Of DataRow)
-            SyncLock Store.SyncRoot
+            SyncLock DataStore.SyncRoot
                 Dim table = OwnTable()
                 For i = 0 To criteria.Length - 2 Step 2
                     If Not table.Columns.Contains(CStr(criteria(i))) Then table.Columns.Add(CStr(criteria(i)), GetType(String))
@@ -333,13 +333,13 @@ Namespace GBasic
         ''' Adds the record as a new row; the file is written when commit is True.
         ''' </summary>
         Protected Function StoreAdd(ByVal commit As Boolean) As Boolean
-            SyncLock Store.SyncRoot
+            SyncLock DataStore.SyncRoot
                 Dim table = OwnTable()
                 Dim row = table.NewRow()
                 SaveTo(row)
                 table.Rows.Add(row)
                 _row = row
-                If commit Then Store.Commit()
+                If commit Then DataStore.Commit()
             End SyncLock
             Return True
         End Function
@@ -349,20 +349,20 @@ Namespace GBasic
         ''' </summary>
         Protected Function StoreUpdate(ByVal commit As Boolean) As Boolean
             If Not IsStored Then Return NotFound(New Object() {})
-            SyncLock Store.SyncRoot
+            SyncLock DataStore.SyncRoot
                 OwnTable()
                 SaveTo(_row)
-                If commit Then Store.Commit()
+                If commit Then DataStore.Commit()
             End SyncLock
             Return True
         End Function
 
         Protected Function StoreDelete(ByVal commit As Boolean) As Boolean
             If Not IsStored Then Return NotFound(New Object() {})
-            SyncLock Store.SyncRoot
+            SyncLock DataStore.SyncRoot
                 _row.Delete()
                 _row = Nothing
-                If commit Then Store.Commit()
+                If commit Then DataStore.Commit()
             End SyncLock
             Return True
         End Function

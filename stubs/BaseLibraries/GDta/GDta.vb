@@ -2,7 +2,6 @@
 ' publisher): its enums, the connection GMDB, the statics of GGDta and the G records, over the
 ' store "GDta" (GBasic.GStore: the XML file that G7.ini names under [Data] GDta).
 Imports System.Collections.Generic
-Imports System.Runtime.CompilerServices
 Imports GBasic
 Imports GDta.GDeclaration
 Imports GDta.GDTAPersist
@@ -480,15 +479,5 @@ Namespace GDta
         Public Contract_Code As New GBString
         Public Contractor As New GBString
     End Class
-
-    Public Module GDtaExtensions
-        ''' <summary>
-        ''' Same date and time (GBasic's GBDate has no IsEgalTo yet).
-        ''' </summary>
-        <Extension()>
-        Public Function IsEgalTo(ByVal value As GBDate, ByVal other As GBDate) As Boolean
-            Return other IsNot Nothing AndAlso value.Value = other.Value
-        End Function
-    End Module
 
 End Namespace
