@@ -8,24 +8,25 @@ Namespace GDTACommon
     
     <System.SerializableAttribute(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1"),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common"),  _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common", IsNullable:=false)>  _
     Partial Public Class Catalog
         
-        Public TimePeriods As TimePeriod()
+        Public Property TimePeriods As TimePeriod()
         
-        Public PriceCategories As Category()
+        Public Property PriceCategories As Category()
         
-        Public ConsumerCategories As Category()
+        Public Property ConsumerCategories As Category()
         
-        Public ProductCategories As Category()
+        Public Property ProductCategories As Category()
         
-        Public ValidityCategories As Category()
+        Public Property ValidityCategories As Category()
         
-        Public PriceLists As PriceList()
+        Public Property PriceLists As PriceList()
         
-        Public Products As Product()
+        Public Property Products As Product()
         
-        Public AttributeTypes As AttributeType()
+        Public Property AttributeTypes As AttributeType()
         
         ''' <summary>
         ''' Reads a Catalog from its XML. False, with the error set, when the XML does not fit.
@@ -47,14 +48,15 @@ Namespace GDTACommon
     
     <System.SerializableAttribute(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1"),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common"),  _
+     System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common", IsNullable:=false)>  _
     Partial Public Class Contractor
         
-        Public ContractorName As LocalizedText()
+        Public Property ContractorName As LocalizedText()
         
-        Public ContractorDescription As LocalizedText()
+        Public Property ContractorDescription As LocalizedText()
         
-        Public DefaultCalculationRule As String
+        Public Property DefaultCalculationRule As String
         
         ''' <summary>
         ''' Reads a Contractor from its XML. False, with the error set, when the XML does not fit.
@@ -79,9 +81,9 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class LocalizedText
         
-        Public LanguageCode As LanguageCodeEnum
+        Public Property LanguageCode As LanguageCodeEnum
         
-        Public Text As String
+        Public Property Text As String
         
     End Class
     
@@ -106,7 +108,7 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlIncludeAttribute(GetType(TimeRange))>  _
     Partial Public Class TimePeriod
         
-        Public Id As String
+        Public Property Id As String
         
     End Class
     
@@ -116,9 +118,9 @@ Namespace GDTACommon
     Partial Public Class TimeRange
         Inherits TimePeriod
         
-        Public Start As Date
+        Public Property Start As Date
         
-        Public [End] As Date
+        Public Property [End] As Date
         
     End Class
     
@@ -127,11 +129,11 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class Category
         
-        Public Id As String
+        Public Property Id As String
         
-        Public Name As LocalizedText()
+        Public Property Name As LocalizedText()
         
-        Public Description As LocalizedText()
+        Public Property Description As LocalizedText()
         
     End Class
     
@@ -140,11 +142,11 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AttributeType
         
-        Public Id As String
+        Public Property Id As String
         
-        Public Name As LocalizedText()
+        Public Property Name As LocalizedText()
         
-        Public Description As LocalizedText()
+        Public Property Description As LocalizedText()
         
     End Class
     
@@ -153,10 +155,10 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class PriceList
         
-        Public Id As String
+        Public Property Id As String
         
         <System.Xml.Serialization.XmlElementAttribute("PriceListItem")>  _
-        Public PriceListItem As PriceListItem()
+        Public Property PriceListItem As PriceListItem()
         
     End Class
     
@@ -165,9 +167,9 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class PriceListItem
         
-        Public TimePeriodId As String
+        Public Property TimePeriodId As String
         
-        Public UnitPrice As Price
+        Public Property UnitPrice As Price
         
     End Class
     
@@ -176,7 +178,7 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class Price
         
-        Public Amount As Decimal
+        Public Property Amount As Decimal
         
     End Class
     
@@ -187,22 +189,22 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlIncludeAttribute(GetType(MerchandizeProduct))>  _
     Partial Public Class Product
         
-        Public Id As String
+        Public Property Id As String
         
-        Public Name As LocalizedText()
+        Public Property Name As LocalizedText()
         
-        Public Description As LocalizedText()
+        Public Property Description As LocalizedText()
         
-        Public IsAdditionalProductOnly As Boolean
+        Public Property IsAdditionalProductOnly As Boolean
         
         <System.Xml.Serialization.XmlArrayItemAttribute("Id")>  _
-        Public PriceCategoryIds As String()
+        Public Property PriceCategoryIds As String()
         
-        Public PriceMaps As PriceMap()
+        Public Property PriceMaps As PriceMap()
         
-        Public CalculationSettings As CalculationSetting()
+        Public Property CalculationSettings As CalculationSetting()
         
-        Public Attributes As AttributeMapItem()
+        Public Property Attributes As AttributeMapItem()
         
     End Class
     
@@ -212,9 +214,9 @@ Namespace GDTACommon
     Partial Public Class TicketProduct
         Inherits Product
         
-        Public DepotPossible As Boolean
+        Public Property DepotPossible As Boolean
         
-        Public ContactRequired As Boolean
+        Public Property ContactRequired As Boolean
         
     End Class
     
@@ -224,7 +226,7 @@ Namespace GDTACommon
     Partial Public Class MerchandizeProduct
         Inherits Product
         
-        Public AdditionalProductItems As AdditionalProductItemMapItem()
+        Public Property AdditionalProductItems As AdditionalProductItemMapItem()
         
     End Class
     
@@ -233,12 +235,12 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class PriceMap
         
-        Public PriceCategoryId As String
+        Public Property PriceCategoryId As String
         
-        Public ConsumerCategoryId As String
+        Public Property ConsumerCategoryId As String
         
         <System.Xml.Serialization.XmlElementAttribute("PriceListId")>  _
-        Public PriceListId As String()
+        Public Property PriceListId As String()
         
     End Class
     
@@ -247,9 +249,9 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class CalculationSetting
         
-        Public PriceCategoryId As String
+        Public Property PriceCategoryId As String
         
-        Public CalculationRule As String
+        Public Property CalculationRule As String
         
     End Class
     
@@ -258,7 +260,7 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class PriceCategoryKey
         
-        Public PriceCategoryId As String
+        Public Property PriceCategoryId As String
         
     End Class
     
@@ -267,9 +269,9 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AttributeMapItem
         
-        Public Key As PriceCategoryKey
+        Public Property Key As PriceCategoryKey
         
-        Public Value As AttributeMapValue
+        Public Property Value As AttributeMapValue
         
     End Class
     
@@ -278,7 +280,7 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AttributeMapValue
         
-        Public Attribute As ProductAttribute
+        Public Property Attribute As ProductAttribute
         
     End Class
     
@@ -287,11 +289,11 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class ProductAttribute
         
-        Public Key As String
+        Public Property Key As String
         
-        Public Category As AttributeCategoryEnum
+        Public Property Category As AttributeCategoryEnum
         
-        Public IsVariable As Boolean
+        Public Property IsVariable As Boolean
         
     End Class
     
@@ -309,9 +311,9 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AdditionalProductItemMapItem
         
-        Public Key As PriceCategoryKey
+        Public Property Key As PriceCategoryKey
         
-        Public Value As AdditionalProductItemMapValue
+        Public Property Value As AdditionalProductItemMapValue
         
     End Class
     
@@ -320,7 +322,7 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AdditionalProductItemMapValue
         
-        Public AdditionalProductItem As AdditionalProductItem
+        Public Property AdditionalProductItem As AdditionalProductItem
         
     End Class
     
@@ -329,11 +331,11 @@ Namespace GDTACommon
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.skidata.com/contractor/dtaservice/v9_1/common")>  _
     Partial Public Class AdditionalProductItem
         
-        Public ProductId As String
+        Public Property ProductId As String
         
-        Public UsageType As AdditionalProductUsageEnum
+        Public Property UsageType As AdditionalProductUsageEnum
         
-        Public Quantity As Integer
+        Public Property Quantity As Integer
         
     End Class
     
