@@ -63,6 +63,8 @@ Namespace GData
 
         Public Shared Function GetCurrency(ByVal currencyId As String) As GCurrency
             Dim result As New GCurrency
+            ' A code alone (the currency code of a journal line) names the currency by its code.
+            If GGBasic.GetCompanyCodeFromId(currencyId).Value = "" Then Return Found(result.FindBy("Code", GGBasic.GetCodeFromId(currencyId)), result)
             Return Found(result.Find(GGBasic.GetCompanyCodeFromId(currencyId), GGBasic.GetCodeFromId(currencyId)), result)
         End Function
 
