@@ -150,13 +150,13 @@ Namespace GData
         End Property
 
         ''' <summary>
-        ''' GData's texts (the language names): Message\GMGData.txt under GPath.
+        ''' GData's texts (the language names): Message\GMGData.txt under G7Path, beside the texts of the parts.
         ''' </summary>
         Public ReadOnly Property MMessage As GMMessage
             Get
                 If _mMessage Is Nothing Then
                     _mMessage = New GMMessage
-                    _mMessage.Init(Path.Combine(Path.Combine(GB.GPath, "Message"), "GMGData.mdb"))
+                    _mMessage.Init(Path.Combine(Path.Combine(GB.G7Path, "Message"), "GMGData.mdb"))
                 End If
                 Return _mMessage
             End Get
