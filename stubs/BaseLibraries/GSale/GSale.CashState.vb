@@ -276,15 +276,43 @@ Namespace GSale
             Return True
         End Function
 
+        ''' <summary>
+        ''' The journal field a history filter's attribute names, when its id is not a field's name.
+        ''' </summary>
+        Private Shared ReadOnly _filterFields As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"TransactionNumber", "TransactionCode"}, {"TransactionAmount", "Amount"}, {"B2BCustomer", "ContractCustomerCode"},
+            {"B2CCustomer", "ClientCode"}, {"Order", "OrderCode"}, {"PaymentType", "PaymentTypeCode"}, {"PaymentAmount", "Amount"},
+            {"PermissionNumber", "NumFirstTicket"}}
+
+        ''' <summary>
+        ''' True when a line of the transaction holds each value asked (a list item by its code,
+        ''' numbers as numbers); an attribute whose "Indifferent" flag is set is left out.
+        ''' </summary>
         Private Shared Function Matches(ByVal lines As List(Of GSOperation), ByVal attributes As Object) As Boolean
+            Dim indifferent As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For Each attribute As Object In DirectCast(attributes, Collections.IEnumerable)
-                If attribute Is Nothing OrElse String.IsNullOrEmpty(CStr(attribute.Value)) Then Continue For
+                If attribute IsNot Nothing AndAlso CStr(attribute.AttributeTypeId).StartsWith("Indifferent") AndAlso TypeOf attribute.Value Is Boolean AndAlso CBool(attribute.Value) Then indifferent.Add(CStr(attribute.AttributeTypeId).Substring(11))
+            Next
+            For Each attribute As Object In DirectCast(attributes, Collections.IEnumerable)
+                If attribute Is Nothing OrElse attribute.Value Is Nothing OrElse TypeOf attribute.Value Is Boolean Then Continue For
+                Dim value As Object = attribute.Value
+                If TypeOf value Is Skidata.Services.BaseView Then value = GGBasic.GetCodeFromId(DirectCast(value, Skidata.Services.BaseView).Id).Value
+                Dim wanted = GStore.ToText(value)
                 Dim name As String = GGBasic.GetCodeFromId(CStr(attribute.AttributeTypeId)).Value
+                If wanted = "" OrElse indifferent.Contains(name) Then Continue For
+                If _filterFields.ContainsKey(name) Then name = _filterFields(name)
                 Dim field = GetType(GSOperation).GetField(name, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
                 If field Is Nothing Then Continue For
-                If Not lines.Exists(Function(o) GStore.ToText(field.GetValue(o)) = CStr(attribute.Value)) Then Return False
+                If Not lines.Exists(Function(o) SameValue(GStore.ToText(field.GetValue(o)), wanted)) Then Return False
             Next
             Return True
+        End Function
+
+        Private Shared Function SameValue(ByVal stored As String, ByVal wanted As String) As Boolean
+            Dim a, b As Decimal
+            If Decimal.TryParse(stored, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, a) AndAlso
+               Decimal.TryParse(wanted, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, b) Then Return a = b
+            Return stored = wanted
         End Function
 
 #End Region
