@@ -241,12 +241,18 @@ Namespace GSale
         End Function
 
         ''' <summary>
-        ''' The payments of a transaction as a DAO recordset: the journal is no DAO database, so
-        ''' there is none to give (the error says so).
+        ''' The payments of a transaction that hold the values the attributes ask (see Matches), as
+        ''' a DAO recordset of their InternalRef.
         ''' </summary>
         Public Function FindPaymentOperationFromTransaction(ByVal transactionCode As Integer, ByVal attributes As Object, ByRef recordset As DAO.Recordset, ByRef count As Integer) As Boolean
-            count = 0
-            Return Fail("The sale journal is not a DAO database", "GSCashState", "FindPaymentOperationFromTransaction", CStr(transactionCode))
+            Dim table As New DataTable
+            table.Columns.Add("InternalRef", GetType(Double))
+            For Each operation In Operations(transactionCode)
+                If GSaleRecord.GSL.IsPaymentOperation(operation.OperationType) AndAlso (attributes Is Nothing OrElse Matches(New List(Of GSOperation) From {operation}, attributes)) Then table.Rows.Add(operation.InternalRef)
+            Next
+            count = table.Rows.Count
+            recordset = New DAO.Recordset(table)
+            Return True
         End Function
 
         ''' <summary>
