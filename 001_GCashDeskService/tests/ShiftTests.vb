@@ -34,24 +34,35 @@ Public Class ShiftTests
     End Sub
 
     <Fact>
-    Public Sub UnderTheFrenchFiscalRuleTheShiftSignatureIsVerified()
+    Public Sub UnderTheFrenchFiscalRuleAShiftWhoseSignedJournalChangedIsClosed()
+        Dim transaction = NewTransaction()
+        Dim payment = Pay(transaction, Sell(transaction, "1;DAY;1").Amount)
+        Transactions.CloseTransaction(Login, Shift, transaction)
         Dim config = New GData.GDGlobal().GD.GDConfig
         config.FrenchFiscalRule = True
         Try
             Assert.True(Shifts.VerifyShiftSignature(Login, Shift).Value)
+            Transactions.RemovePaymentOperation(Login, Shift, transaction, payment)
+
+            Assert.Equal("The shift is not certified and has been closed.", Shifts.VerifyShiftSignature(Login, Shift).Message)
         Finally
             config.FrenchFiscalRule = False
+            OpenCurrentShift()
         End Try
     End Sub
 
     <Fact>
-    Public Sub AClosedShiftIsNoLongerTheCurrentOne()
-        Assert.True(Shifts.ValidateCloseShift(Login, Shift).Value)
+    Public Sub AClosedShiftLeavesNoCurrentShiftUntilTheNextOneOpens()
+        Dim transaction = NewTransaction()
+        Pay(transaction, Sell(transaction, "1;DAY;1").Amount)
+        Dim closed = Shift
+        Assert.True(Shifts.ValidateCloseShift(Login, closed).Value)
 
-        Dim closed = CloseAndReopen()
+        Assert.True(Shifts.CloseShift(Login, closed, True).Value)
 
+        Assert.Equal("", Shifts.GetCurrentShift(Login).Id)
+        Assert.True(OpenCurrentShift().Value)
         Assert.NotEqual(closed.Id, Shift.Id)
-        Assert.False(Shifts.GetShift(Login, closed.Id).StringRepresentation.EndsWith("Desk supervisor"))
     End Sub
 
     <Fact>
