@@ -40,6 +40,9 @@ Module Program
         Show("InitForSplashScreen", desk.InitForSplashScreen())
         Show("InitForLogin", desk.InitForLogin())
 
+        ' The company requires the dongle, which this machine lacks (the check always refuses): a
+        ' cashier is refused, and the sale goes on with the admin cashier, whom the code's own
+        ' rule exempts (GLoginService.vb:485-486).
         Dim logins = LoginServiceManager.MyInstance
         Dim login = SignIn("ANNA", "anna")
         Show("ValidateLogin ANNA", logins.ValidateLogin(login))
@@ -76,7 +79,10 @@ Module Program
             Show("  line", String.Format("{0}  {1} x {2:0.00} = {3:0.00}", line.StringRepresentation, line.Quantity, line.UnitPrice, line.Amount))
         Next
         Dim total = transactions.GetTransaction(login, transaction.Id).Amount
-        Show("Total", total.ToString("0.00"))
+        Dim currencies = CurrencyServiceManager.MyInstance
+        Dim euro = currencies.GetMainCurrency(login)
+        Dim franc = currencies.GetCurrency(login, "1;CHF")
+        Show("Total", currencies.Format(total, euro) & " (" & currencies.Format(currencies.Convert(total, euro, franc), franc) & ")")
 
         ' Cash: the amount due rounded to the coins, then 100.00 given and the change handed back.
         Dim payments = PaymentOperationServiceManager.MyInstance
@@ -94,6 +100,7 @@ Module Program
         Show("Change given", transactions.AddPaymentOperation(login, shift, transaction, change))
         Show("CloseTransaction", transactions.CloseTransaction(login, shift, transaction))
 
+        ' The cashier may leave once the last transaction is paid; then the shift is closed.
         login.LoginMode = LoginModeEnum.LoginLogout
         Show("ValidateLogout", LogoutServiceManager.MyInstance.ValidateLogout(login, shift, transaction))
         Show("CloseShift", shifts.CloseShift(login, shift, True))

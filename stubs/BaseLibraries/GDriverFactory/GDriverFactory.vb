@@ -61,7 +61,7 @@ Namespace GDriverFactory
         ''' The driver of the customer display the devices found.
         ''' </summary>
         Public Shared Function CreateDisplayDriver(ByVal display As GDevice.GDisplay) As GDevice.GDisplayDriver
-            Return New GDevice.GDisplayDriver
+            Return New GDevice.GDisplayDriver(display)
         End Function
     End Class
 
