@@ -253,17 +253,14 @@ Namespace GData
         End Function
 
         ''' <summary>
-        ''' Fills the template from the print context and hands the text to the request (its
-        ''' EditedText member, when the device library's request has one).
+        ''' Fills the template from the print context and hands the text to the request, which is
+        ''' then queued for its printer (not for a preview).
         ''' </summary>
         Public Function PrepareToEdit(ByVal request As GDevice.GRequest, ByVal preview As Boolean) As Boolean
             Dim gd = New GDGlobal().GD
             _editedText = Regex.Replace(Template, "\{([\w\.]+)\}", Function(m) FieldText(gd, m.Groups(1).Value))
-            Try
-                CObj(request).EditedText = _editedText
-            Catch ex As MissingMemberException
-            End Try
-            Return True
+            request.EditedText = _editedText
+            Return preview OrElse request.AddNew()
         End Function
 
         Private Shared Function FieldText(ByVal target As Object, ByVal path As String) As String

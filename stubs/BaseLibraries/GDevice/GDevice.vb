@@ -354,10 +354,55 @@ Namespace GDevice
                     request.Status = GDeclaration.ERequestStatus.FeederEmpty
                 End If
             Else
+                If request.RequestType = GDeclaration.ERequestType.PRINTING Then Encode(request)
                 request.NumberOfPrinted += 1
                 request.Status = GDeclaration.ERequestStatus.SUPPORT_ADDED
             End If
             Write(request, request.Status.ToString())
+        End Sub
+
+        ''' <summary>
+        ''' The encoder: a ticket whose support is a card gets the card (the one to check, else a
+        ''' new one) and its permissions, handed to the access control with their new ids (UPID).
+        ''' </summary>
+        Private Shared Sub Encode(ByVal request As GRequest)
+            If request.Support Is Nothing Then Return
+            Dim printSupport = GData.GPrintSupport.FindValidPrintSupport(request.Support.CompanyCode, request.Support.Code, GDeclaration.SupportTypeEnum.ISSUING)
+            If printSupport Is Nothing OrElse printSupport.MediaType = GDeclaration.MediaTypeEnum.None Then Return
+            Dim chipType = If(printSupport.MediaType = GDeclaration.MediaTypeEnum.ChipCard, GDeclaration.EChipType.Rfid, GDeclaration.EChipType.Unknown)
+            Dim serial = request.SerialNumberToCheck.Value
+            If serial = "" OrElse Not GGDevice.ExtractChipIdAndSerialNumber(serial, chipType, serial) Then
+                serial = If(serial = "", New GBGlobal().GB.InternalRef().ToString("0", CultureInfo.InvariantCulture), serial)
+            End If
+            request.SerialNumber.Value = serial
+            If chipType = GDeclaration.EChipType.Rfid Then request.RFDataCarrier = New GRFDataCarrier With {.Descriptor = New GRFDataCarrierDescriptor With {.SerialNumber = serial}}
+            For Each rticket As GRTicketCode In request.RTicketsCodes
+                If rticket.PermissionUPID <> "" Then Continue For
+                Dim permission As New GSDControl.PermissionView(New GSDControl.DataCarrierIdView(chipType, serial)) With {
+                    .CompanyCode = request.CompanyCode.Value, .Label = request.Description, .PriceGroupCompanyCode = request.CompanyCode.Value,
+                    .PriceGroupCode = request.PriceGroupCode.Value, .StartValididityDate = rticket.StartValidity, .EndValidityDate = rticket.EndValidity,
+                    .TicketPrice = rticket.Price, .TicketNumber = request.GetControlNumber(), .CashDeskCode = request.CashDeskCode.Value,
+                    .IsDeposit = request.IsDeposit, .B2CCustomerCode = request.ClientCode.Value, .B2BCustomerCode = request.ContractCustomerCode.Value}
+                SetTicket(permission, rticket.TicketCode)
+                If New GSDControl.GSDGlobal().GGSDC.AddPermission(permission) Then rticket.PermissionUPID = permission.Id
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The ticket of a request's ticket code "code usage" (DAY1 is ticket DAY for 1 unit).
+        ''' </summary>
+        Private Shared Sub SetTicket(ByVal permission As GSDControl.PermissionView, ByVal ticketCode As String)
+            For cut = ticketCode.Length - 1 To 1 Step -1
+                Dim usage As Short
+                If Not Short.TryParse(ticketCode.Substring(cut), NumberStyles.None, CultureInfo.InvariantCulture, usage) Then Exit For
+                If New GData.GTicket().Find(permission.CompanyCode, ticketCode.Substring(0, cut), usage) Then
+                    permission.TicketCompanyCode = permission.CompanyCode
+                    permission.TicketCode = ticketCode.Substring(0, cut)
+                    permission.TicketUsage = usage
+                    Return
+                End If
+            Next
+            permission.TicketCode = ticketCode
         End Sub
 
         ''' <summary>
@@ -379,6 +424,7 @@ Namespace GDevice
             For Each info In request.MoreInfos
                 lines.Add("  info " & info)
             Next
+            If request.EditedText <> "" Then lines.Add("  text " & request.EditedText)
             AppendLine("Printer" & request.LocalPrinterCode, String.Join(Environment.NewLine, lines.ToArray()))
         End Sub
 
@@ -398,6 +444,10 @@ Namespace GDevice
         Public StatusText As String = ""
         Public RequestType As GDeclaration.ERequestType
         Public Description As String = ""
+        ''' <summary>
+        ''' The text the printing format made for the ticket or receipt.
+        ''' </summary>
+        Public EditedText As String = ""
         Public LogMessage As String = ""
         Public Code As New GBString
         Public CompanyCode As New GBString
