@@ -5,7 +5,7 @@ Namespace GBasic
     ''' The message domains of the cash-desk service's message texts.
     ''' </summary>
     Public Enum MsgSectionEnum
-        Gcashdeskservice = 1
+        Gcashdeskservice = 15
     End Enum
 
 End Namespace

@@ -718,15 +718,88 @@ Namespace GDevice
         End Property
 
         ''' <summary>
-        ''' The fiscal device's driver: there is none here.
+        ''' The fiscal device's driver, when the device is enabled.
         ''' </summary>
-        Public ReadOnly Property Adapter As Object
+        Public ReadOnly Property Adapter As Skidata.FiscalDevices.IFiscalDevice
+            Get
+                Return If(IsEnabled, GFiscalAdapter.Device, Nothing)
+            End Get
+        End Property
 
         Public ReadOnly Property Params As GFiscalDeviceParams
             Get
                 Return New GFiscalDeviceParams With {.DeviceId = Setting("FiscalDeviceId"), .CommunicationChannel = Setting("FiscalChannel")}
             End Get
         End Property
+    End Class
+
+    ''' <summary>
+    ''' The fiscal device: it records the shift, the transactions with their items and payments,
+    ''' and the end of day in &lt;GLocalPath&gt;\Devices\FiscalDevice.txt. A test sets State to
+    ''' make it not ready.
+    ''' </summary>
+    Public Class GFiscalAdapter
+        Implements Skidata.FiscalDevices.IFiscalDevice, Skidata.FiscalDevices.IShift
+
+        Public Shared ReadOnly Device As New GFiscalAdapter
+        Public Shared State As New Skidata.FiscalDevices.StateInfo With {.FiscalDeviceReady = True, .Description = ""}
+        Private _total As Decimal
+
+        Public ReadOnly Property Capabilities As New Skidata.FiscalDevices.DeviceCapabilities Implements Skidata.FiscalDevices.IFiscalDevice.Capabilities
+
+        Public ReadOnly Property DeviceState As Skidata.FiscalDevices.StateInfo Implements Skidata.FiscalDevices.IFiscalDevice.DeviceState
+            Get
+                Return State
+            End Get
+        End Property
+
+        Private Shared Sub Write(ByVal line As String)
+            AppendLine("FiscalDevice", line)
+        End Sub
+
+        Public Function Install(ByVal configuration As Skidata.FiscalDevices.FiscalDeviceConfiguration) As Skidata.FiscalDevices.MethodResult Implements Skidata.FiscalDevices.IFiscalDevice.Install
+            Write(String.Format("install {0} {1} desk={2} currency={3} owner={4}", configuration.DeviceId, configuration.CommunicationChannel, configuration.CashDeskId, configuration.CurrencyIsoCode, configuration.Owner.Name))
+            Return New Skidata.FiscalDevices.MethodResult(True, "")
+        End Function
+
+        Public Sub SetDisplayLanguage(ByVal culture As CultureInfo) Implements Skidata.FiscalDevices.IFiscalDevice.SetDisplayLanguage
+            Write("language " & culture.Name)
+        End Sub
+
+        Public Sub OpenShift(ByVal cashier As Skidata.FiscalDevices.Cashier) Implements Skidata.FiscalDevices.IShift.OpenShift
+            Write(String.Format("open shift {0} {1} {2}", cashier.ShiftId, cashier.Code, cashier.Name))
+        End Sub
+
+        Public Sub CloseShift() Implements Skidata.FiscalDevices.IShift.CloseShift
+            Write("close shift")
+        End Sub
+
+        Public Sub OpenTransaction(ByVal transaction As Skidata.FiscalDevices.TransactionData) Implements Skidata.FiscalDevices.IFiscalDevice.OpenTransaction
+            _total = 0
+            Write(String.Format(CultureInfo.InvariantCulture, "open transaction {0} {1:yyyy-MM-dd HH:mm} voucher={2} customer={3}", transaction.TransactionId, transaction.TransactionDate, transaction.Voucher, If(transaction.Customer Is Nothing, "", transaction.Customer.Name)))
+        End Sub
+
+        Public Sub AddItem(ByVal item As Skidata.FiscalDevices.Item) Implements Skidata.FiscalDevices.IFiscalDevice.AddItem
+            _total += item.Amount
+            Write(String.Format(CultureInfo.InvariantCulture, "item {0} '{1}' {2} x {3:0.00} = {4:0.00} tax={5}", item.Code, item.Text, item.Quantity, item.UnitPrice, item.Amount, item.TaxId))
+        End Sub
+
+        Public Sub AddPayment(ByVal payment As Skidata.FiscalDevices.Payment) Implements Skidata.FiscalDevices.IFiscalDevice.AddPayment
+            Write(String.Format(CultureInfo.InvariantCulture, "payment {0} {1} '{2}' {3:0.00}{4}", payment.Type, payment.Code, payment.Text, payment.Amount,
+                                If(payment.ForeignCurrency Is Nothing, "", String.Format(CultureInfo.InvariantCulture, " ({0:0.00} {1})", payment.ForeignCurrency.Amount, payment.ForeignCurrency.CurrencyIsoCode))))
+        End Sub
+
+        Public Sub CloseTransaction() Implements Skidata.FiscalDevices.IFiscalDevice.CloseTransaction
+            Write(String.Format(CultureInfo.InvariantCulture, "close transaction total={0:0.00}", _total))
+        End Sub
+
+        Public Sub EndOfDay() Implements Skidata.FiscalDevices.IFiscalDevice.EndOfDay
+            Write("end of day")
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Write("close")
+        End Sub
     End Class
 
     Public Class GFiscalDeviceParams
