@@ -1,10 +1,12 @@
-' Stand-in for the maker's GDevice library: the printers with their request queue, the customer
-' display, the fiscal device's parameters and the settings of the cash desk's devices. The devices
+' Stand-in for the maker's GDevice library: the printers with their request queue and encoder, the
+' customer display, the fiscal device and the settings of the cash desk's devices. The devices
 ' are plain stand-ins: a request added to the queue is taken into process and completed as the
 ' callers poll for it (the status moves Waiting/INITIALIZED -> START_PRINTING -> SUPPORT_ADDED, or
 ' Done for a recycling), and what a device was sent is appended to its text file under
-' <GLocalPath>\Devices (Printer<local code>.txt, Display.txt ...). A test makes the next treated
-' request fail by setting GGDevice.NextFailureStatus (and NextFailureText).
+' <GLocalPath>\Devices (Printer<local code>.txt, Display.txt, FiscalDevice.txt ...). A ticket whose
+' support holds cards is encoded: its card and permissions go to the access control (GSDControl).
+' A test makes the next treated request fail by setting GGDevice.NextFailureStatus (and
+' NextFailureText).
 ' Settings: [Devices] TouchScreen, Display, DisplayMessage, InvoicePrinter, CashDrawer,
 ' FiscalDevice, FiscalDeviceId, FiscalChannel; [Printers] <local code>=Name;TypeCode;Type;
 ' DistantCode;Connection.
