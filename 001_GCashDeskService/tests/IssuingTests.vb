@@ -139,6 +139,26 @@ Public Class IssuingTests
     End Sub
 
     <Fact>
+    Public Sub TicketsWaitWhileTheFiscalPrinterIsNotReady()
+        Dim transaction = NewTransaction()
+        Dim line = SoldOnMedium(transaction, 1)
+        GDevice.GFiscalAdapter.State = New SkiData.FiscalDevices.StateInfo With {.FiscalDeviceReady = False, .ErrorCode = 7, .Description = "Paper out"}
+        Dim view As IssuingView
+        Try
+            view = Poll(transaction, Issuing.StartTicketsIssuing(Login, Shift, transaction, line))
+            Assert.Equal(IssuingStatusEnum.InError, view.Status)
+            Assert.Equal("The fiscal printer is not ready: Paper out", view.MessageName)
+        Finally
+            GDevice.GFiscalAdapter.State = New SkiData.FiscalDevices.StateInfo With {.FiscalDeviceReady = True}
+        End Try
+
+        Assert.True(Issuing.ContinueIssuing(Login, Shift, transaction, view, IssuingStatusManagementModeEnum.MediaRetry, Nothing).Value)
+
+        Assert.Equal(IssuingStatusEnum.Issued, Poll(transaction, view).Status)
+        Assert.Equal(1, view.IssuingQuantity)
+    End Sub
+
+    <Fact>
     Public Sub AReceiptPrintsTheTransactionTotalButNotForAnOrder()
         Dim transaction = NewTransaction()
         SoldOnMedium(transaction, 2)
