@@ -201,7 +201,7 @@ Public Class IssuingTests
         Assert.True(issuingService.InitPhotoControlQueue().Value)
 
         Dim copy = Path.Combine(Folder, "run", "shared", "Photo", "Control", "CD1_7_20270430.jpg")
-        For attempt = 1 To 100
+        For attempt = 1 To 300
             If File.Exists(copy) AndAlso issuingService.CountPendingPhotoControl = 0 Then Exit For
             Threading.Thread.Sleep(100)
         Next

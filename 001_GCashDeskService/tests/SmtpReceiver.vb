@@ -4,17 +4,22 @@ Imports System.Net.Sockets
 
 ''' <summary>
 ''' The local SMTP receiver the e-mail tests send to (smtp_receiver.py, Python's standard smtpd),
-''' started once per run on 127.0.0.1; each message it gets is a file of MailFolder.
+''' started once per run on a free port of 127.0.0.1, which the start writes into the company's mail
+''' settings of the run's data; each message it gets is a file of MailFolder.
 ''' </summary>
 Public Module SmtpReceiver
 
-    Public Const Port As Integer = 2525
+    Public Port As Integer
     Public MailFolder As String
     Private _process As Process
 
     Public Sub Start()
         If _process IsNot Nothing Then Return
         MailFolder = Path.Combine(Path.GetTempPath(), "smtp-" & Guid.NewGuid().ToString("N"))
+        Dim probe As New TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Port = DirectCast(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
         _process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" {1} ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "smtp_receiver.py"), Port, MailFolder)) With {.UseShellExecute = False})
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() If Not _process.HasExited Then _process.Kill()
         For attempt = 1 To 50
