@@ -425,10 +425,15 @@ Public Class GPaymentOperationService
 
         ' The OleDb parameter is matched by position to the ?, not by name. Owner_Id is embedded
         ' as a SQL literal through VBtoSQL.
-        Dim paymentAdapter As New System.Data.OleDb.OleDbDataAdapter("SELECT *," & (New GBasic.GBString(ownerId)).VBtoSQL() & " AS Owner_Id FROM [SOperation] WHERE InternalRef=?", GetDatabaseConnectionString())
-        ' The payment operation Id must be numeric, or Integer.Parse throws.
-        paymentAdapter.SelectCommand.Parameters.AddWithValue("InternalRef", Integer.Parse(paymentOperation.Id))
-        paymentAdapter.Fill(_paymentOperationDataSet, "SOperation")
+        ' Without the journal's database provider the query fails: the report goes on without
+        ' the payment's row.
+        Try
+            Dim paymentAdapter As New System.Data.OleDb.OleDbDataAdapter("SELECT *," & (New GBasic.GBString(ownerId)).VBtoSQL() & " AS Owner_Id FROM [SOperation] WHERE InternalRef=?", GetDatabaseConnectionString())
+            ' The payment operation Id must be numeric, or Integer.Parse throws.
+            paymentAdapter.SelectCommand.Parameters.AddWithValue("InternalRef", Integer.Parse(paymentOperation.Id))
+            paymentAdapter.Fill(_paymentOperationDataSet, "SOperation")
+        Catch ex As Exception
+        End Try
 
         Dim listSPayment As New Dictionary(Of String, GSale.GSPaymentMoreInfo)()
         Dim listSP As New Generic.List(Of GSale.GSPaymentMoreInfo)()

@@ -1934,16 +1934,22 @@ Public Class GProductOperationService
         ' If the id is not numeric, TryParse leaves internalRef at 0, and the query then selects
         ' rows with InternalRef = 0.
         Double.TryParse(productOperation.Id, internalRef)
-        Dim saleAdapter As New System.Data.OleDb.OleDbDataAdapter( _
+        ' Without the journal's database provider the queries fail: the report goes on without
+        ' their rows.
+        Dim saleAdapter As System.Data.OleDb.OleDbDataAdapter = Nothing
+        Try
+            saleAdapter = New System.Data.OleDb.OleDbDataAdapter( _
             "SELECT *," & _
             (New GBasic.GBString(columnNameSOperationOwnerId)).VBtoSQL() & " AS Owner_Id FROM [SOperation] WHERE InternalRef=?",
             HelperModule.GetDatabaseConnectionString())
-        ' OLE DB parameters are positional: this value binds to the single ? in the query, and the
-        ' name passed here does not matter.
-        saleAdapter.SelectCommand.Parameters.AddWithValue("InternalRef", internalRef)
+            ' OLE DB parameters are positional: this value binds to the single ? in the query, and the
+            ' name passed here does not matter.
+            saleAdapter.SelectCommand.Parameters.AddWithValue("InternalRef", internalRef)
 
-        ' Fill DataTable SOperation for numero dCollection.
-        saleAdapter.Fill(_productDataSet, "SOperation")
+            ' Fill DataTable SOperation for numero dCollection.
+            saleAdapter.Fill(_productDataSet, "SOperation")
+        Catch ex As Exception
+        End Try
 
         ' New DataTable dNewIssuingMedium.
         Dim newDIssuingMedium As CashDeskDataSet.IssuingMediumRow = _productDataSet.IssuingMedium.NewIssuingMediumRow
@@ -1974,16 +1980,21 @@ Public Class GProductOperationService
         ' The adapter and connection string are reused for the second query. The earlier parameter
         ' is removed because this command text has no placeholder, and its values are concatenated
         ' into the text.
-        saleAdapter.SelectCommand.Parameters.Clear()
-        saleAdapter.SelectCommand.CommandText = "SELECT * FROM [SOperation] WHERE CompanyCode" & _
+        If saleAdapter IsNot Nothing Then
+            Try
+                saleAdapter.SelectCommand.Parameters.Clear()
+                saleAdapter.SelectCommand.CommandText = "SELECT * FROM [SOperation] WHERE CompanyCode" & _
                                                      company.Code.VBtoSQLEgal & _
                                                      " AND SCashState_InternalRef" & _
                                                      operation.SCashState_InternalRef.VBtoSQLEgal & _
                                                      " AND MainInternalRef=" & _
                                                      operation.InternalRef.ToString
 
-        ' Get all the other main sale operations of the conforming cash state.
-        saleAdapter.Fill(_productDataSet, "AdditionalProduct")
+                ' Get all the other main sale operations of the conforming cash state.
+                saleAdapter.Fill(_productDataSet, "AdditionalProduct")
+            Catch ex As Exception
+            End Try
+        End If
 
         ' The printed total is the main amount plus quantity × ticket price for every linked
         ' ticket operation. Example: main amount 50 with two links of quantity 2 at 10 gives 90,

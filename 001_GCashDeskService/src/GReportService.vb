@@ -772,10 +772,10 @@ Public Class GReportService
         sSQL &= " GROUP BY [TicketCompanyCode], [TicketCode], [Usage], [PriceGroupCode],"
         sSQL &= " [CashDeskCode], [" & ticketNumberFieldName & "], [TicketLabel], [TicketPrice], [CompanyCode]"
         sSQL &= " ORDER BY [" & ticketNumberFieldName & "] asc"
-        ' Fill errors are caught and dropped. A failing query leaves the SOperation table
-        ' empty and the report is still returned.
-        Dim oleDataAdapter As New OleDb.OleDbDataAdapter(sSQL, GetDatabaseConnectionString)
+        ' Connection and fill errors are caught and dropped. A failing query leaves the
+        ' SOperation table empty and the report is still returned.
         Try
+            Dim oleDataAdapter As New OleDb.OleDbDataAdapter(sSQL, GetDatabaseConnectionString)
             oleDataAdapter.Fill(_cancellationsDataSet, "SOperation")
         Catch ex As Exception
         End Try

@@ -289,16 +289,13 @@ Partial Module HelperModule
                     End If
                 End If
 
-                ' The attributes of the operation. Without the sale journal's database provider the
-                ' query fails, and the invoice goes on without them.
-                Try
-                    Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("CompanyCode", GCOM.Code.Value)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SCashState_InternalRef", GSOAll.SCashState_InternalRef.Value)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SOperation_InternalRef", GSOAll.InternalRef)
-                    MyCommandAdditionalAttribute.Fill(DataSetCaddy, "AdditionalAttribute")
-                Catch ex As Exception
-                End Try
+                ' The attributes of the operation, read from the journal.
+                Dim SaleMoreInfos As New Generic.List(Of GSale.GSSaleMoreInfo)
+                If GSOAll.FindAllSSaleMoreInfos(SaleMoreInfos) Then
+                    For Each SaleMoreInfo In SaleMoreInfos
+                        DataSetCaddy.AdditionalAttribute.AddAdditionalAttributeRow(SaleMoreInfo.CompanyCode.Value, SaleMoreInfo.SCashState_InternalRef.Value, SaleMoreInfo.SOperation_InternalRef, SaleMoreInfo.InternalRef, SaleMoreInfo.Code.Value, SaleMoreInfo.Info.Value, SaleMoreInfo.Store.Value, CShort(SaleMoreInfo.Quantity), SaleMoreInfo.NumOrder, String.Empty, String.Empty, 0, Nothing)
+                    Next
+                End If
             Next
         End If
 

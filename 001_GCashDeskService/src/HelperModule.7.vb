@@ -430,12 +430,16 @@ Partial Friend Module HelperModule
                     ' This query runs once per printed operation. Fill appends to
                     ' AdditionalAttribute, so the table collects the rows of all operations. GCOM
                     ' is set only when login is given, and it is read here and throughout the
-                    ' company section.
-                    Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("CompanyCode", GCOM.Code.Value)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SCashState_InternalRef", GSOAll.SCashState_InternalRef.Value)
-                    MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SOperation_InternalRef", GSOAll.InternalRef)
-                    MyCommandAdditionalAttribute.Fill(DataSetCaddy, "AdditionalAttribute")
+                    ' company section. Without the journal's database provider the query fails,
+                    ' and the invoice goes on without the attributes.
+                    Try
+                        Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)
+                        MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("CompanyCode", GCOM.Code.Value)
+                        MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SCashState_InternalRef", GSOAll.SCashState_InternalRef.Value)
+                        MyCommandAdditionalAttribute.SelectCommand.Parameters.AddWithValue("SOperation_InternalRef", GSOAll.InternalRef)
+                        MyCommandAdditionalAttribute.Fill(DataSetCaddy, "AdditionalAttribute")
+                    Catch ex As Exception
+                    End Try
                 End If
             Next
         End If

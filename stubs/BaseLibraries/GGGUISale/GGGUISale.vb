@@ -62,9 +62,15 @@ Namespace GGGUISale
             Return True
         End Function
 
+        ''' <summary>
+        ''' The cash desk's counters, made at their first use.
+        ''' </summary>
         Public Function FindSCashDesk(ByVal companyCode As GBString, ByVal cashDeskCode As GBString, ByRef cashDesk As GSCashdesk) As Boolean
             If cashDesk Is Nothing Then cashDesk = New GSCashdesk
-            Return cashDesk.Find(companyCode, cashDeskCode)
+            If cashDesk.Find(companyCode, cashDeskCode) Then Return True
+            cashDesk.CompanyCode.Value = companyCode.Value
+            cashDesk.CashDeskCode.Value = cashDeskCode.Value
+            Return cashDesk.Save(True)
         End Function
 
         ''' <summary>

@@ -1,20 +1,22 @@
 ' Stand-in for the maker's GReport library: the report builders (GReportXxx.Make) compute the rows
 ' of the shift's reports from the sale journal, and GGReport hands them out. The journal is read
-' straight from GSale's store, the shift being the last cash state (GSCashState with the highest
+' straight from GSale's store, the shift being the last cash state (SCashState with the highest
 ' InternalRef), and labels and names from GData's store:
-'   GSale GSCashState: InternalRef
-'   GSale GSOperation: SCashState_InternalRef, InternalRef, TransactionCode, OperationType,
+'   GSale SCashState: InternalRef
+'   GSale SOperation: SCashState_InternalRef, InternalRef, TransactionCode, OperationType,
 '     OperationDate, CompanyCode, TicketCompanyCode, TicketCode, Usage, TicketLabel,
 '     PriceGroupCode, Quantity, TicketPrice, CurrencyTicketPrice, Amount, CurrencyAmount,
 '     Difference, PaymentTypeCode, CurrencyCode, ContractCustomerCode, Voucher, OrderCode,
 '     StartValidityDate, Deposit, NumFirstTicket
-'   GSale GSSaleMoreInfo: SCashState_InternalRef, SOperation_InternalRef, Code, Info
-'   GSale GSRecycledKeycard: SCashState_InternalRef, CompanyCode, InternalRef, SerialNumber,
+'   GSale SSaleMoreInfo: SCashState_InternalRef, SOperation_InternalRef, Code, Info
+'   GSale SRecycledKeycard: SCashState_InternalRef, CompanyCode, InternalRef, SerialNumber,
 '     RecycledDate
 '   GData GCompany: Code, Name; GPriceGroup, GPaymentType, GMoreInfo: CompanyCode, Code, Label;
-'     GContractCustomer: CompanyCode, Code, Name; GCurrency: CompanyCode, Code, CodeAlpha, CFormat
+'     GContractCustomer: CompanyCode, Code, Name; GCurrency: CompanyCode, Code, CodeAlpha, CFormat;
+'     GDConfig: CompanyCode, TermPayment_Code
 ' A product row has a ticket code, a payment row a payment type code; a free product is a product
-' row with no amount. The euro columns are the amounts in the operation's currency.
+' row with no amount; a cancellation counts against its product. The euro columns are the amounts
+' in the operation's currency.
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.Globalization
@@ -106,7 +108,7 @@ Namespace GReport
         Public ReadOnly Operations As List(Of DataRow)
 
         Public Sub New()
-            Dim cashStates = GStore.Get("GSale").Data.Tables("GSCashState")
+            Dim cashStates = GStore.Get("GSale").Data.Tables("SCashState")
             If cashStates IsNot Nothing Then
                 Dim last As Double = Double.MinValue
                 For Each row As DataRow In cashStates.Rows
@@ -116,7 +118,7 @@ Namespace GReport
                     End If
                 Next
             End If
-            Operations = Rows("GSOperation")
+            Operations = Rows("SOperation")
         End Sub
 
         ''' <summary>
@@ -168,6 +170,14 @@ Namespace GReport
             Dim result As GSale.GDeclaration.EOperation
             [Enum].TryParse(Text(row, "OperationType"), True, result)
             Return result
+        End Function
+
+        ''' <summary>
+        ''' -1 for a cancellation (the journal keeps it with the figures of the line it cancels),
+        ''' 1 for any other row.
+        ''' </summary>
+        Public Shared Function Sign(ByVal row As DataRow) As Integer
+            Return If(New GSale.GSLGlobal().GSL.IsCancelOperation(OperationType(row)), -1, 1)
         End Function
 
         ''' <summary>
@@ -268,9 +278,9 @@ Namespace GReport
                     line.EuroUnitPrice.Value = GJournal.Number(row, "CurrencyTicketPrice")
                     groups(key) = line
                 End If
-                line.Quantity += CInt(GJournal.Number(row, "Quantity"))
-                line.Amount.Value += GJournal.Number(row, "Amount")
-                line.euroAmount.Value += GJournal.Number(row, "CurrencyAmount")
+                line.Quantity += GJournal.Sign(row) * CInt(GJournal.Number(row, "Quantity"))
+                line.Amount.Value += GJournal.Sign(row) * GJournal.Number(row, "Amount")
+                line.euroAmount.Value += GJournal.Sign(row) * GJournal.Number(row, "CurrencyAmount")
             Next
             Return GJournal.Keep(GGReport.Current.SaleBooks, groups.Values, Function(r) r.CompanyCode.Value & "|" & r.Ticket.Value & "|" & r.PriceGroupCode.Value)
         End Function
@@ -290,7 +300,7 @@ Namespace GReport
                 info1 = CStr(fields.FreeBookInfo1_Code.Value)
                 info2 = CStr(fields.FreeBookInfo2_Code.Value)
             End If
-            Dim infos = journal.Rows("GSSaleMoreInfo")
+            Dim infos = journal.Rows("SSaleMoreInfo")
             Dim groups As New Dictionary(Of String, GRSFreeBook)
             For Each row In journal.Operations
                 If Not GJournal.IsProduct(row) OrElse GJournal.Number(row, "Amount") <> 0 OrElse GJournal.Number(row, "Quantity") = 0 Then Continue For
@@ -317,7 +327,7 @@ Namespace GReport
                     End If
                     groups(key) = line
                 End If
-                line.InfoQte += CInt(GJournal.Number(row, "Quantity"))
+                line.InfoQte += GJournal.Sign(row) * CInt(GJournal.Number(row, "Quantity"))
             Next
             Return GJournal.Keep(GGReport.Current.FreeBooks, groups.Values, Function(r) r.NumTicket.ToString("D10") & r.Ticket.Value & "|" & r.PriceGroupCode.Value)
         End Function
@@ -351,7 +361,8 @@ Namespace GReport
 
     ''' <summary>
     ''' The contract customers' (B2B) sales, one row an operation: on credit when the transaction
-    ''' has no payment, in cash when it has one, by order when the operation has an order.
+    ''' has no payment but on account (GDConfig's term payment type), in cash when it has one, by
+    ''' order when the operation has an order.
     ''' </summary>
     Public Class GReportSTermBook
         Public Function Make() As Boolean
@@ -377,9 +388,9 @@ Namespace GReport
                 line.Deposit.Value = {"true", "1"}.Contains(GJournal.Text(row, "Deposit").ToLowerInvariant())
                 line.UnitPrice.Value = GJournal.Number(row, "TicketPrice")
                 line.EuroUnitPrice.Value = GJournal.Number(row, "CurrencyTicketPrice")
-                line.Quantity = CInt(GJournal.Number(row, "Quantity"))
-                line.Amount.Value = GJournal.Number(row, "Amount")
-                line.euroAmount.Value = GJournal.Number(row, "CurrencyAmount")
+                line.Quantity = GJournal.Sign(row) * CInt(GJournal.Number(row, "Quantity"))
+                line.Amount.Value = GJournal.Sign(row) * GJournal.Number(row, "Amount")
+                line.euroAmount.Value = GJournal.Sign(row) * GJournal.Number(row, "CurrencyAmount")
                 If GJournal.Text(row, "OrderCode") <> "" Then
                     line.OrderAmount.Value = line.Amount.Value
                     line.EuroOrderAmount.Value = line.euroAmount.Value
@@ -397,12 +408,12 @@ Namespace GReport
         End Function
 
         ''' <summary>
-        ''' The transactions of the shift that hold a payment.
+        ''' The transactions of the shift that hold a payment other than on account.
         ''' </summary>
         Friend Shared Function PaidTransactions(ByVal journal As GJournal) As HashSet(Of String)
             Dim result As New HashSet(Of String)
             For Each row In journal.Operations
-                If GJournal.IsPayment(row) Then result.Add(GJournal.Text(row, "TransactionCode"))
+                If GJournal.IsPayment(row) AndAlso GJournal.Text(row, "PaymentTypeCode") <> GJournal.Lookup("GDConfig", "TermPayment_Code", "CompanyCode", GJournal.Text(row, "CompanyCode")) Then result.Add(GJournal.Text(row, "TransactionCode"))
             Next
             Return result
         End Function
@@ -433,8 +444,8 @@ Namespace GReport
                     groups(key) = line
                 End If
                 line.NbOperation += 1
-                line.Amount.Value += GJournal.Number(row, "Amount")
-                line.EuroAmount.Value += GJournal.Number(row, "CurrencyAmount")
+                line.Amount.Value += GJournal.Sign(row) * GJournal.Number(row, "Amount")
+                line.EuroAmount.Value += GJournal.Sign(row) * GJournal.Number(row, "CurrencyAmount")
             Next
             Return GJournal.Keep(GGReport.Current.ListTerms, groups.Values, Function(r) r.CompanyCode.Value & "|" & r.ContractCustomerCode.Value & "|" & r.OperationDate.Value.ToString("o"))
         End Function
@@ -447,7 +458,7 @@ Namespace GReport
         Public Function Make() As Boolean
             Dim journal As New GJournal
             Dim lines As New List(Of GRSRecycledKeycard)
-            For Each row In journal.Rows("GSRecycledKeycard")
+            For Each row In journal.Rows("SRecycledKeycard")
                 Dim line As New GRSRecycledKeycard
                 line.CompanyCode.Value = GJournal.Text(row, "CompanyCode")
                 line.SCashState_InternalRef.Value = journal.CashStateRef

@@ -143,7 +143,7 @@ Namespace GSale
                 Case FindFirstSOperationFromTransactionModeEnum.OnlySOperations
                     operations = all.FindAll(Function(o) gsl.IsSaleOperation(o.OperationType))
                 Case FindFirstSOperationFromTransactionModeEnum.Other_sales
-                    operations = all.FindAll(Function(o) gsl.IsSaleOperation(o.OperationType) AndAlso Not gsl.IsCancelOperation(o.OperationType))
+                    operations = all.FindAll(Function(o) Not gsl.IsCancelOperation(o.OperationType))
                 Case FindFirstSOperationFromTransactionModeEnum.Cancelled_sales_including_error_sales
                     operations = all.FindAll(Function(o) gsl.IsCancelOperation(o.OperationType) OrElse o.FindAllSErrors(Nothing))
                 Case Else

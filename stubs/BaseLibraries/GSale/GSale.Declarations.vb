@@ -102,7 +102,7 @@ Namespace GSale.GDeclaration
         ONLY_PRINTING = 2
         ''' <summary>Cancellations and the lines that carry errors.</summary>
         Cancelled_sales_including_error_sales = 3
-        ''' <summary>The product lines that are not cancellations.</summary>
+        ''' <summary>Every operation but the cancellations: the header, the lines and the payments.</summary>
         Other_sales = 4
     End Enum
 
