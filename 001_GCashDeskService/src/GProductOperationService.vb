@@ -1939,9 +1939,9 @@ Public Class GProductOperationService
         Dim saleAdapter As System.Data.OleDb.OleDbDataAdapter = Nothing
         Try
             saleAdapter = New System.Data.OleDb.OleDbDataAdapter( _
-            "SELECT *," & _
-            (New GBasic.GBString(columnNameSOperationOwnerId)).VBtoSQL() & " AS Owner_Id FROM [SOperation] WHERE InternalRef=?",
-            HelperModule.GetDatabaseConnectionString())
+                "SELECT *," & _
+                (New GBasic.GBString(columnNameSOperationOwnerId)).VBtoSQL() & " AS Owner_Id FROM [SOperation] WHERE InternalRef=?",
+                HelperModule.GetDatabaseConnectionString())
             ' OLE DB parameters are positional: this value binds to the single ? in the query, and the
             ' name passed here does not matter.
             saleAdapter.SelectCommand.Parameters.AddWithValue("InternalRef", internalRef)
