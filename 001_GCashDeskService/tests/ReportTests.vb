@@ -119,12 +119,15 @@ Public Class ReportTests
 
     <Fact>
     Public Sub ThePaymentsReportListsEachPayment()
-        Dim before = Rows(Report("DummyPaymentsId"), "PaymentsReport").Count
+        Dim payments = Function() Rows(Report("DummyPaymentsId"), "PaymentsReport").Select(Function(r) r("PaymentTypeCode") & " " & r("Amount")).ToList()
+        Dim before = payments()
         SaleWithCancellation()
-        Dim after = Rows(Report("DummyPaymentsId"), "PaymentsReport")
+        Dim added = payments()
+        For Each payment In before
+            added.Remove(payment)
+        Next
 
-        Assert.Equal(before + 2, after.Count)
-        Assert.Equal({"CARD 20", "CASH 14.93"}, after.Skip(before).Select(Function(r) r("PaymentTypeCode") & " " & r("Amount")).OrderBy(Function(s) s))
+        Assert.Equal({"CARD 20", "CASH 14.93"}, added.OrderBy(Function(p) p))
     End Sub
 
     ''' <summary>
