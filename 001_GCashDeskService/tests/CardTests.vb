@@ -98,4 +98,78 @@ Public Class CardTests
         Assert.Equal("Unknown barcode 777", read.ErrorMessage)
     End Sub
 
+    <Fact>
+    Public Sub TheCardAndPermissionReportsShowFeaturesSalesAndRides()
+        Dim card = Read(SellOnNewCard()).DataCarrier
+        Dim reports = Cards.GetDataCarrierReports(Login, Shift, Nothing, Nothing, card)
+        Assert.Equal({"Features", "Sales history", "Use history"}, reports.Select(Function(r) r.StringRepresentation))
+
+        Dim features = Cards.GetDataCarrierReportDocument(Login, Shift, Nothing, Nothing, card, reports(0)).Render()
+        Dim sales = Cards.GetDataCarrierReportDocument(Login, Shift, Nothing, Nothing, card, reports(1)).Render()
+
+        Assert.Contains("Permission=Day pass adult | ValidityStartDate=" & Date.Today.ToString("d"), features)
+        Assert.Contains("Table SaleOperation (1 rows)", sales)
+        Assert.Contains("ProductLabel=Day pass adult", sales)
+
+        card = Read("1-04A1B2C3").DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim permission = Me.Permission(card)
+        reports = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, permission)
+        Dim permissionFeatures = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, permission, reports(0)).Render()
+        Dim rides = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, permission, reports.Last()).Render()
+
+        Assert.Contains("PermissionNumberValue: 5001", permissionFeatures)
+        Assert.Contains("PriceValue: 49.90 EUR", permissionFeatures)
+        Assert.Contains("Table HistoryReport (2 rows)", rides)
+        Assert.Contains("Location=Summit chair | Date=2026-12-01 11:40:00", rides)
+    End Sub
+
+    ''' <summary>
+    ''' The attributes a host sends back: every attribute type with its default value.
+    ''' </summary>
+    Private Shared Function Defaults(ByVal types As AttributeTypeView()) As AttributeView()
+        Return types.Select(Function(t) New AttributeView(t.Id, t.StringRepresentation, t.Id, t.DefaultValue, AttributeViewSource.DeclarationValue)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub APermissionIsBlockedUnblockedAndItsRidesShownOnTheWeb()
+        Dim card = Read(SellOnNewCard()).DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim blocking = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card)).Single(Function(a) a.Id = "Blocking")
+        Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, Nothing, Nothing, card, application, Permission(card), blocking)
+        Assert.Equal({"BlockingStartDate", "BlockingEndDate", "BlockingMessage"}, types.Select(Function(t) t.Id))
+        Assert.True(Cards.ValidatePermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), blocking).Value)
+
+        Assert.Equal("Blocked.", Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), blocking, Defaults(types)).Message)
+
+        card = Read(card.Id).DataCarrier
+        Assert.Equal({"WebRideHistory", "Unblocking", "Cancellation"}, Actions(card))
+        Dim features = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, Permission(card))(0)
+        Assert.Contains("BlockedValue: Blocked", Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, Permission(card), features).Render())
+        Dim unblocking = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card)).Single(Function(a) a.Id = "Unblocking")
+        Assert.Equal("Unblocked.", Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), unblocking, Nothing).Message)
+        card = Read(card.Id).DataCarrier
+        Assert.Equal({"WebRideHistory", "Blocking", "Cancellation"}, Actions(card))
+
+        card = Read("1-04A1B2C3").DataCarrier
+        Dim history = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card))(0)
+        Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), history, Nothing)
+        Assert.Contains(" http://rides.valley.example/RideHistory?DataCarrier=1-04A1B2C3&Permission=17&", DeviceLines("Browser").Last())
+    End Sub
+
+    <Fact>
+    Public Sub ABlockedCardOffersOnlyItsUnblocking()
+        Dim card = Read(SellOnNewCard()).DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim actions = Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, card, application)
+        Assert.Equal({"WebRideHistory", "Blocking", "Unblocking"}, actions.Select(Function(a) a.Id))
+        Dim types = Cards.GetApplicationActionAttributeTypes(Login, Shift, Nothing, Nothing, card, application, actions(1))
+
+        Assert.Equal("Blocked.", Cards.PerformApplicationAction(Login, Shift, Nothing, Nothing, card, application, actions(1), Defaults(types)).Message)
+
+        Assert.Equal({"WebRideHistory", "Unblocking"}, Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application).Select(Function(a) a.Id))
+        Assert.Equal("Unblocked.", Cards.PerformApplicationAction(Login, Shift, Nothing, Nothing, card, application, actions(2), Nothing).Message)
+        Assert.Contains("Blocking", Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application).Select(Function(a) a.Id))
+    End Sub
+
 End Class
