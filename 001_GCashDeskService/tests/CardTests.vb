@@ -172,4 +172,30 @@ Public Class CardTests
         Assert.Contains("Blocking", Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application).Select(Function(a) a.Id))
     End Sub
 
+    <Fact>
+    Public Sub RecyclingNeedsTheRightAndErasesACardOrAnExpiredPermission()
+        Dim bob = SignIn("BOB", "bob")
+        Assert.False(Cards.GetDataCarrierRight(bob, Shift, Nothing, DataCarrierFunctionEnum.Recycle).Value)
+        Assert.True(Cards.GetDataCarrierRight(Login, Shift, Nothing, DataCarrierFunctionEnum.Recycle).Value)
+        Dim card = Read("1-0E1F2A3B").DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim recycling = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card)).Single(Function(a) a.Id = "Recycling")
+        Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, Nothing, Nothing, card, application, Permission(card), recycling)
+
+        Assert.StartsWith("Recycled permissions: 1.", Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), recycling, Defaults(types)).Message)
+
+        Assert.Equal("6-day pass adult", Assert.Single(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application)).StringRepresentation)
+
+        card = Read(SellOnNewCard()).DataCarrier
+        Assert.Empty(Cards.GetDataCarrierActions(bob, Shift, Nothing, Nothing, card))
+        recycling = Assert.Single(Cards.GetDataCarrierActions(Login, Shift, Nothing, Nothing, card))
+        Assert.True(Cards.ValidateDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling).Value)
+        Dim media = DirectCast(Cards.GetDataCarrierActionAttributeTypes(Login, Shift, Nothing, Nothing, card, recycling).Single(), ListAttributeTypeView)
+        Dim medium As New AttributeView(media.Id, "", media.Id, media.List.Single(), AttributeViewSource.DeclarationValue)
+
+        Assert.Equal("Recycled cards: 1." & vbCrLf & vbCrLf & "Read the card again on Key card.", Cards.PerformDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling, {medium}).Message)
+
+        Assert.Null(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application))
+    End Sub
+
 End Class

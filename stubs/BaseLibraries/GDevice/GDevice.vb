@@ -348,6 +348,7 @@ Namespace GDevice
             If request.RequestType = GDeclaration.ERequestType.Recycle Then
                 If request.SerialNumber.Value <> "" Then
                     request.RRecycledKeycards.Add(request.SerialNumber.Value)
+                    Recycled(request)
                     request.NumberOfPrinted = 1
                     request.Status = GDeclaration.ERequestStatus.Done
                 Else
@@ -358,6 +359,22 @@ Namespace GDevice
                 request.Status = GDeclaration.ERequestStatus.SUPPORT_ADDED
             End If
             Write(request, request.Status.ToString())
+        End Sub
+
+        ''' <summary>
+        ''' The card erased: the access control drops its permissions, or those the request names
+        ''' (one permission id a line of PermissionsRawData).
+        ''' </summary>
+        Private Shared Sub Recycled(ByVal request As GRequest)
+            Dim carrier As New GSDControl.DataCarrierIdView(request.SerialNumber.Value)
+            Dim gsdc = New GSDControl.GSDGlobal().GGSDC
+            If request.PermissionsRawData Is Nothing Then
+                gsdc.RecycleDataCarrier(carrier)
+                Return
+            End If
+            For Each permissionId In CStr(request.PermissionsRawData).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                gsdc.RecycleDataCarrier(carrier, permissionId)
+            Next
         End Sub
 
         ''' <summary>

@@ -630,6 +630,13 @@ Namespace GSDControl
             ticket.PermissionSerialNumber = AccessControlPermId
         End Sub
 
+        ''' <summary>
+        ''' A permission as text (a card answer's raw data): its id.
+        ''' </summary>
+        Public Overrides Function ToString() As String
+            Return Id
+        End Function
+
         Friend Shared Function FindAll(ByVal serialNumber As String) As List(Of PermissionView)
             Return New PermissionView().StoreFindAll(Of PermissionView)("SerialNumber", serialNumber)
         End Function
