@@ -30,14 +30,16 @@ Partial Friend Module HelperModule
         ' Integer.Parse throws FormatException on a non-integer transaction id.
         tmp_GSOperation.TransactionCode = Integer.Parse(transaction.Id)
 
-        ' There are four base types, chosen by the refund flag and OrderVoucher. Operations linked
-        ' to a main operation get their link type later.
+        ' There are five base types, chosen by the refund flag, the cancellation read from a card
+        ' and OrderVoucher. Operations linked to a main operation get their link type later.
         If productOperation.Type = Skidata.CashDeskServices.ProductOperationTypeEnum.BasketRefund Then
             If productOperation.OrderVoucher Then
                 tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.FridgeClear
             Else
                 tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.Basket
             End If
+        ElseIf productOperation.Type = Skidata.CashDeskServices.ProductOperationTypeEnum.Cancellation Then
+            tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.CANCEL_WITH_REFUND
         Else
             If productOperation.OrderVoucher Then
                 tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.Order

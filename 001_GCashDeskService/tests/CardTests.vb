@@ -143,13 +143,13 @@ Public Class CardTests
         Assert.Equal("Blocked.", Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), blocking, Defaults(types)).Message)
 
         card = Read(card.Id).DataCarrier
-        Assert.Equal({"WebRideHistory", "Unblocking", "Cancellation"}, Actions(card))
+        Assert.Equal({"WebRideHistory", "Unblocking", "Cancellation", "Refund"}, Actions(card))
         Dim features = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, Permission(card))(0)
         Assert.Contains("BlockedValue: Blocked", Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, Permission(card), features).Render())
         Dim unblocking = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card)).Single(Function(a) a.Id = "Unblocking")
         Assert.Equal("Unblocked.", Cards.PerformPermissionAction(Login, Shift, Nothing, Nothing, card, application, Permission(card), unblocking, Nothing).Message)
         card = Read(card.Id).DataCarrier
-        Assert.Equal({"WebRideHistory", "Blocking", "Cancellation"}, Actions(card))
+        Assert.Equal({"WebRideHistory", "Blocking", "Cancellation", "Reloading", "Refund"}, Actions(card))
 
         card = Read("1-04A1B2C3").DataCarrier
         Dim history = Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, application, Permission(card))(0)
@@ -196,6 +196,120 @@ Public Class CardTests
         Assert.Equal("Recycled cards: 1." & vbCrLf & vbCrLf & "Read the card again on Key card.", Cards.PerformDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling, {medium}).Message)
 
         Assert.Null(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application))
+    End Sub
+
+    <Fact>
+    Public Sub CancellingAPermissionYieldsTheCancellationLinesTheHostAdds()
+        Dim card = Read(SellOnNewCard()).DataCarrier
+        Dim transaction = NewTransaction()
+        Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
+        Dim application = Me.Application(card, "AccessControl")
+        Dim cancellation = Cards.GetPermissionActions(Login, Shift, transaction, line, card, application, Permission(card)).Single(Function(a) a.Id = "Cancellation")
+        Assert.True(Cards.ValidatePermissionAction(Login, Shift, transaction, line, card, application, Permission(card), cancellation).Value)
+        Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, transaction, line, card, application, Permission(card), cancellation)
+        Assert.Equal({"CancellationPrice", "ValidityEndDate", "ValidityStartDate", "PriceCategory", "B2BCustomer", "B2CCustomer"}, types.Select(Function(t) t.Id))
+        Assert.Equal(49.9D, types(0).DefaultValue)
+        Dim priceCategory As New AttributeView("PriceCategory", "", "PriceCategory", types(3).DefaultValue, AttributeViewSource.DeclarationValue)
+        Assert.Equal(49.9D, Assert.Single(Cards.SetPermissionActionAttribute(Login, Shift, transaction, line, card, application, Permission(card), cancellation, priceCategory)).DefaultValue)
+
+        Dim cancelled = Assert.Single(Cards.GetProductOperationsFromPermissionAction(Login, Shift, transaction, line, card, application, Permission(card), cancellation, Defaults(types)))
+
+        Assert.Equal(ProductOperationTypeEnum.Cancellation, cancelled.Type)
+        Assert.Equal({"1;DAY;1", "1;PUBLIC", card.Id}, {cancelled.ProductId, cancelled.PriceCategoryId, cancelled.DataCarrierId})
+        cancelled.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.ValidateProductOperation(Login, Shift, transaction, cancelled).Value)
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, cancelled).Value)
+        Assert.Equal(-49.9D, Transactions.GetTransaction(Login, transaction.Id).Amount)
+        Assert.Null(IssuingServiceManager.MyInstance.StartTicketsIssuing(Login, Shift, transaction, cancelled))
+        Dim actions = Me.Actions(Read(card.Id).DataCarrier)
+        Assert.DoesNotContain("Cancellation", actions)
+        Assert.Contains("Recycling", actions)
+        Pay(transaction, -49.9D)
+    End Sub
+
+    <Fact>
+    Public Sub RefundReloadAndPayLaterYieldTheirProductLines()
+        Dim transaction = NewTransaction()
+        Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
+        Dim lines As New Dictionary(Of String, ProductOperationView)
+        For Each id In {"1-0C0FFEE3", "1-0C0FFEE4"}
+            Dim card = Read(id).DataCarrier
+            Dim application = Me.Application(card, "AccessControl")
+            For Each action In Cards.GetPermissionActions(Login, Shift, transaction, line, card, application, Permission(card)).Where(Function(a) {"Refund", "Reloading", "Paylater"}.Contains(a.Id))
+                Assert.True(Cards.ValidatePermissionAction(Login, Shift, transaction, line, card, application, Permission(card), action).Value)
+                Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, transaction, line, card, application, Permission(card), action)
+                lines(id & " " & action.Id) = Cards.GetProductOperationsFromPermissionAction(Login, Shift, transaction, line, card, application, Permission(card), action, Defaults(types)).Single()
+            Next
+        Next
+
+        Dim refund = lines("1-0C0FFEE3 Refund")
+        Assert.Equal({"RefundByCard", "1;DAY;1"}, {refund.SourceId, refund.ProductId})
+        Assert.Equal(-4 * 49.9D, refund.Amount)
+        Dim reload = lines("1-0C0FFEE3 Reloading")
+        Assert.Equal({"ReloadingByCard", "1;DAY;2"}, {reload.SourceId, reload.ProductId})
+        Assert.Equal(94.8D, reload.Amount)
+        Dim payLater = lines("1-0C0FFEE4 Paylater")
+        Assert.Equal({"PaylaterByCard", "1;DAY;1"}, {payLater.SourceId, payLater.ProductId})
+        Assert.Equal(49.9D, payLater.Amount)
+        Assert.False(lines.ContainsKey("1-0C0FFEE3 Paylater"))
+        payLater.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, payLater).Value)
+        Pay(transaction, 49.9D)
+    End Sub
+
+    ''' <summary>
+    ''' The configurator's preferences, as the host's configurator plug-in gives them.
+    ''' </summary>
+    Private Class Preferences
+        Inherits Skidata.ConfiguratorServices.PreferenceService
+
+        Public Property Preference As New Skidata.ConfiguratorServices.PreferenceView
+
+        Public Overrides Function GetCurrentPreference(ByVal login As Skidata.Services.LoginView) As Skidata.ConfiguratorServices.PreferenceView
+            Return Preference
+        End Function
+    End Class
+
+    Private Function ValidateCancellation(ByVal id As String, ByVal transaction As TransactionView) As ValidationView
+        Dim card = Read(id).DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim cancellation = Cards.GetPermissionActions(Login, Shift, transaction, Nothing, card, application, Permission(card)).Single(Function(a) a.Id = "Cancellation")
+        Return Cards.ValidatePermissionAction(Login, Shift, transaction, Nothing, card, application, Permission(card), cancellation)
+    End Function
+
+    <Fact>
+    Public Sub ACancellationOutOfTheSeasonOrTheCancelPeriodIsRefused()
+        Dim transaction = NewTransaction()
+        Dim sold = SellOnNewCard()
+        Assert.Equal("The ticket's validity starts before the season.", ValidateCancellation("1-0C0FFEE1", transaction).Message)
+        Assert.True(ValidateCancellation(sold, transaction).Value)
+        Dim configurator As New Preferences
+        configurator.Preference.CancellationPeriod = TimeSpan.FromMilliseconds(1)
+        Skidata.ConfiguratorServices.PreferenceServiceManager.MyInstance.RegisteredServices.Add(configurator)
+        Try
+            Assert.Equal("This transaction can no longer be cancelled.", ValidateCancellation(sold, transaction).Message)
+        Finally
+            Skidata.ConfiguratorServices.PreferenceServiceManager.MyInstance.RegisteredServices.Remove(configurator)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATicketOfAnotherB2BCustomerOrVoucherIsNotCancelled()
+        Dim customers = B2BCustomerServiceManager.MyInstance
+        Dim transaction = NewTransaction()
+        Assert.True(customers.SetTransactionB2BCustomer(Login, Shift, transaction, Nothing, customers.GetB2BCustomer(Login, "1;TOURS")).Value)
+        Sell(transaction, "1;DAY;1")
+        Assert.Equal("The ticket belongs to another B2B customer.", ValidateCancellation("1-0C0FFEE2", transaction).Message)
+        Pay(transaction, 49.9D)
+
+        transaction = NewTransaction()
+        Assert.True(customers.SetTransactionB2BCustomer(Login, Shift, transaction, Nothing, customers.GetB2BCustomer(Login, "1;SKISCHOOL")).Value)
+        Dim additional = TransactionAdditionalDataServiceManager.MyInstance
+        Dim voucher = additional.GetTransactionAttributeType(Login, "Voucher")
+        Assert.True(additional.AddTransactionAttribute(Login, Shift, transaction, New AttributeView(voucher.Id, "", voucher.Id, "V-200", AttributeViewSource.DeclarationValue)).Value)
+        Sell(transaction, "1;DAY;1")
+        Assert.Equal("The voucher does not match the ticket's voucher.", ValidateCancellation("1-0C0FFEE2", transaction).Message)
+        Pay(transaction, 49.9D)
     End Sub
 
 End Class

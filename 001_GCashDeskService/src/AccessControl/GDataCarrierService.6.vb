@@ -279,7 +279,7 @@ Namespace AccessControl
             ' Only the Value of the existing field object is overwritten, so the field must not be
             ' Nothing here.
             _lastFoundValidityStartDate.Value = productOperation.ValidityStartDate
-            validityStartDateAttributeType.DefaultValue = _lastFoundValidityStartDate
+            validityStartDateAttributeType.DefaultValue = _lastFoundValidityStartDate.Value
             validityStartDateAttributeType.MinValue = (GGlobal.MyGData.GDConfig.StartDate.Value)
             validityStartDateAttributeType.MaxValue = (GGlobal.MyGData.GDConfig.EndDate.Value)
             validityStartDateAttributeType.DateType = DateAttributeTypeEnum.Date

@@ -213,9 +213,13 @@ Namespace GBasic
         Public Sub New()
         End Sub
 
+        ''' <summary>
+        ''' A ticket of the cash desk's company ([Settings] CompanyCode).
+        ''' </summary>
         Public Sub New(ByVal usage As String, ByVal code As String)
             Me.Usage = usage
             Me.Code = code
+            CompanyCode = New GBGlobal().GB.Setting("Settings", "CompanyCode", "")
         End Sub
 
         Public Sub New(ByVal companyCode As String, ByVal code As String, ByVal usage As Object)
