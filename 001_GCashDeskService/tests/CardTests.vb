@@ -21,7 +21,8 @@ Public Class CardTests
     Private Function Read(ByVal id As String, Optional ByVal user As LoginView = Nothing) As ReadDataCarrierExView
         GDriverFactory.GReaderFactory.Reader.PresentedId = id
         Dim medium = Cards.GetReadingMedia(If(user, Login), Shift, Nothing, Nothing)
-        Return Cards.ReadDataCarrier(If(user, Login), Shift, Nothing, Nothing, New AttributeView(medium.Id, "", medium.Id, medium.List(0), AttributeViewSource.DeclarationValue))
+        Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
+        Return Cards.ReadDataCarrier(If(user, Login), Shift, Nothing, line, New AttributeView(medium.Id, "", medium.Id, medium.List(0), AttributeViewSource.DeclarationValue))
     End Function
 
     Private Function Application(ByVal card As DataCarrierView, ByVal id As String) As DataCarrierApplicationView
@@ -70,6 +71,7 @@ Public Class CardTests
         Dim card = Read(id).DataCarrier
 
         Assert.Equal(id, card.Id)
+        ' The privilege-card service (82) reads the card too but lists no application of its own.
         Assert.Equal({"AccessControl", "B2CCustomersAndLoyalty"}, Cards.GetApplications(Login, Shift, Nothing, Nothing, card).Select(Function(a) a.Id))
         Assert.Equal("Access control", Application(card, "AccessControl").StringRepresentation)
         Assert.Equal("Day pass adult", Assert.Single(Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, Application(card, "AccessControl"))).StringRepresentation)
@@ -310,6 +312,82 @@ Public Class CardTests
         Sell(transaction, "1;DAY;1")
         Assert.Equal("The voucher does not match the ticket's voucher.", ValidateCancellation("1-0C0FFEE2", transaction).Message)
         Pay(transaction, 49.9D)
+    End Sub
+
+    ''' <summary>
+    ''' The host's customer plug-in (CRM), registered while a test needs it: it shows the
+    ''' customers of the customer server.
+    ''' </summary>
+    Private Class CustomerPlugIn
+        Inherits Skidata.CRMServices.CRMService
+
+        Public Overrides Function GetFullView(ByVal login As Skidata.Services.LoginView, ByVal id As String) As BaseView
+            Dim client As New GGCLient.GClient
+            If Not New GGCLient.GGCGlobal().GGC.FindClient(GBasic.GGBasic.GetCompanyCodeFromId(id), GBasic.GGBasic.GetCodeFromId(id), client) Then Return Nothing
+            Return New Skidata.CRMServices.B2CCustomerView With {.Id = id, .StringRepresentation = client.SurName.Value & " " & client.Name.Value,
+                .B2BCustomerId = GBasic.GGBasic.FormatId(client.ContractCustomer_CompanyCode, client.ContractCustomer_Code)}
+        End Function
+    End Class
+
+    Private Sub WithCustomerPlugIn(ByVal test As Action)
+        Dim plugIn As New CustomerPlugIn
+        Skidata.CRMServices.B2CCustomerServiceManager.MyInstance.RegisteredServices.Add(plugIn)
+        Try
+            test()
+        Finally
+            Skidata.CRMServices.B2CCustomerServiceManager.MyInstance.RegisteredServices.Remove(plugIn)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AMembershipCardShowsItsCustomerAndLoyaltyContract()
+        Dim card = Read("1-0C11E1A2").DataCarrier
+        Dim application = Me.Application(card, "B2CCustomersAndLoyalty")
+        Assert.Equal("Customers and loyalty", application.StringRepresentation)
+
+        Dim permissions = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application)
+
+        Assert.Equal({"Frey", "Membership: Valley members"}, permissions.Select(Function(p) p.StringRepresentation))
+        Assert.Equal({"Features", "Use history"}, Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, permissions(0)).Select(Function(r) r.StringRepresentation))
+        Assert.Null(Cards.GetPermissionActions(Login, Shift, NewTransaction(), Nothing, card, application, permissions(1)))
+        Dim resetting = Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, card, application).Last()
+        Assert.Equal("Reset the customer", resetting.StringRepresentation)
+        Assert.Equal("Not yet implemented.", Cards.ValidateApplicationAction(Login, Shift, Nothing, Nothing, card, application, resetting).Message)
+    End Sub
+
+    <Fact>
+    Public Sub AMilesCardGoesOnTheSaleAndAnUnpaidMembershipCardAddsItsDeposit()
+        Dim transaction = NewTransaction()
+        Dim miles = Read("1-0C11E1A1").DataCarrier
+        Assert.True(Cards.UpdateTransactionFromDataCarrier(Login, Shift, transaction, Nothing, miles).Value)
+        Assert.Equal(miles.Id, transaction.DataCarrierId)
+        Assert.True(Cards.UpdateTransactionFromDataCarrier(Login, Shift, transaction, Nothing, Nothing).Value)
+        Assert.Null(transaction.DataCarrierId)
+
+        Dim membership = Read("1-0C11E1A2").DataCarrier
+        Dim line = NewLine("1;DAY;1")
+        line.B2CCustomerId = "1;C101"
+        Assert.True(Cards.UpdateProductOperationFromDataCarrier(Login, Shift, transaction, line, membership).Value)
+
+        Assert.Equal(membership.Id, line.DataCarrierId)
+        Dim deposit = Assert.Single(Cards.GetProductOperationsFromDataCarrier(Login, Shift, transaction, line, membership))
+        Assert.Equal({"1;KEYCARD;1", "1;C101", membership.Id}, {deposit.ProductId, deposit.B2CCustomerId, deposit.DataCarrierId})
+    End Sub
+
+    <Fact>
+    Public Sub TheCardsCustomersArePreselectedOnItsLine()
+        WithCustomerPlugIn(
+            Sub()
+                Dim transaction = NewTransaction()
+                Dim line = NewLine("1;DAY;1")
+                line.DataCarrierId = Read("1-0C11E1A1").DataCarrier.Id
+
+                Assert.Equal("Lena Berg", Assert.Single(B2CCustomerServiceManager.MyInstance.GetB2CCustomers(Login, Shift, transaction, line)).StringRepresentation)
+                Assert.Equal("1;SKISCHOOL", Assert.Single(B2BCustomerServiceManager.MyInstance.GetB2BCustomers(Login, Shift, transaction, line)).Id)
+
+                line.DataCarrierId = Read("1-0C11E1A2").DataCarrier.Id
+                Assert.Empty(B2BCustomerServiceManager.MyInstance.GetB2BCustomers(Login, Shift, transaction, line))
+            End Sub)
     End Sub
 
 End Class

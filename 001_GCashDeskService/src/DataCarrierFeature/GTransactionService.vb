@@ -384,14 +384,14 @@ Namespace DataCarrierFeature
             ' When no customer is stored, card-driven sources never fall back to the transaction's
             ' customer. Only plain operations do.
             If Not String.IsNullOrEmpty(productOperation.SourceId) Then
-              Return New B2BCustomerView(0) {}
+              Return New B2BCustomerView() {}
             Else
 
               ' The fallback looks up the B2B customer already set on the transaction.
               Dim b2bCustomer As B2BCustomerView = B2BCustomerServiceManager.MyInstance.GetB2BCustomer( _
                   login, transaction.B2BCustomerId)
 
-              If b2bCustomer Is Nothing Then Return New B2BCustomerView(0) {}
+              If b2bCustomer Is Nothing Then Return New B2BCustomerView() {}
 
               Return New B2BCustomerView() {b2bCustomer}
             End If
