@@ -18,11 +18,11 @@ Public Class CardTests
     ''' <summary>
     ''' Reads the card held to the reader on the desk's reading medium.
     ''' </summary>
-    Private Function Read(ByVal id As String, Optional ByVal user As LoginView = Nothing) As ReadDataCarrierExView
+    Private Function Read(ByVal id As String) As ReadDataCarrierExView
         GDriverFactory.GReaderFactory.Reader.PresentedId = id
-        Dim medium = Cards.GetReadingMedia(If(user, Login), Shift, Nothing, Nothing)
+        Dim medium = Cards.GetReadingMedia(Login, Shift, Nothing, Nothing)
         Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
-        Return Cards.ReadDataCarrier(If(user, Login), Shift, Nothing, line, New AttributeView(medium.Id, "", medium.Id, medium.List(0), AttributeViewSource.DeclarationValue))
+        Return Cards.ReadDataCarrier(Login, Shift, Nothing, line, New AttributeView(medium.Id, "", medium.Id, medium.List(0), AttributeViewSource.DeclarationValue))
     End Function
 
     Private Function Application(ByVal card As DataCarrierView, ByVal id As String) As DataCarrierApplicationView
@@ -36,8 +36,8 @@ Public Class CardTests
         Return Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, Application(card, "AccessControl"))(0)
     End Function
 
-    Private Function Actions(ByVal card As DataCarrierView, Optional ByVal transaction As TransactionView = Nothing) As String()
-        Return Cards.GetPermissionActions(Login, Shift, transaction, Nothing, card, Application(card, "AccessControl"), Permission(card)).Select(Function(a) a.Id).ToArray()
+    Private Function Actions(ByVal card As DataCarrierView) As String()
+        Return Cards.GetPermissionActions(Login, Shift, Nothing, Nothing, card, Application(card, "AccessControl"), Permission(card)).Select(Function(a) a.Id).ToArray()
     End Function
 
     ''' <summary>
@@ -165,6 +165,7 @@ Public Class CardTests
         Dim application = Me.Application(card, "AccessControl")
         Dim actions = Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, card, application)
         Assert.Equal({"WebRideHistory", "Blocking", "Unblocking"}, actions.Select(Function(a) a.Id))
+        Assert.True(Cards.ValidateApplicationAction(Login, Shift, Nothing, Nothing, card, application, actions(1)).Value)
         Dim types = Cards.GetApplicationActionAttributeTypes(Login, Shift, Nothing, Nothing, card, application, actions(1))
 
         Assert.Equal("Blocked.", Cards.PerformApplicationAction(Login, Shift, Nothing, Nothing, card, application, actions(1), Defaults(types)).Message)
@@ -198,6 +199,7 @@ Public Class CardTests
         Assert.Equal("Recycled cards: 1." & vbCrLf & vbCrLf & "Read the card again on Key card.", Cards.PerformDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling, {medium}).Message)
 
         Assert.Null(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application))
+        Assert.Equal("Recycled cards: 0.", Cards.RecycleDataCarriers(Login, Shift, Nothing, Nothing, medium).Message)
     End Sub
 
     <Fact>
