@@ -41,25 +41,32 @@ Public Class CardTests
     End Function
 
     ''' <summary>
-    ''' A day pass sold and paid in a transaction of its own, then encoded on a new card: what the
-    ''' ticket encoder does once issuing hands it the ticket (the access control gets the permission,
-    ''' the sale notes the card and the permission id). Returns the card's id.
+    ''' A day pass sold and paid in a transaction of its own, then issued on a new key card: the
+    ''' encoder hands the permission to the access control and the sale notes the card and the
+    ''' permission id. Returns the card's id.
     ''' </summary>
-    Private Function SellOnNewCard(Optional ByVal productId As String = "1;DAY;1") As String
+    Private Function SellOnNewCard(Optional ByVal productId As String = "1;DAY;1", Optional ByRef soldLine As ProductOperationView = Nothing) As String
         Dim transaction = NewTransaction()
         Dim line = Sell(transaction, productId)
+        soldLine = line
+        Dim additional = ProductAdditionalDataServiceManager.MyInstance
+        Dim media = additional.GetProductMedia(Login, Shift, transaction, line)
+        Assert.True(additional.SetProductMedium(Login, Shift, transaction, line, New AttributeView(media.Id, media.Id, media.Id, media.DefaultValue, AttributeViewSource.DeclarationValue)).Value)
         Pay(transaction, line.Amount)
-        Dim sold As New GSale.GSOperation
-        Call New GSale.GSLGlobal().GSL.FindSOperation(line.Id, sold)
-        Dim id = "1-" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpperInvariant()
-        Dim permission As New GSDControl.PermissionView(New GSDControl.DataCarrierIdView(id)) With {
-            .CompanyCode = "1", .Label = sold.TicketLabel.Value, .TicketCompanyCode = "1", .TicketCode = GBasic.GGBasic.GetCodeFromId(productId).Value,
-            .TicketUsage = GBasic.GGBasic.GetValidityUnitFromId(productId), .PriceGroupCompanyCode = "1", .PriceGroupCode = "PUBLIC",
-            .StartValididityDate = line.ValidityStartDate, .EndValidityDate = line.ValidityEndDate, .TicketPrice = line.UnitPrice, .CashDeskCode = "CD1"}
-        Assert.True(New GSDControl.GSDGlobal().GGSDC.AddPermission(permission))
-        GIssuingService.MyInstance.AddSerialNumberAndUPID(permission, id, line)
+        Dim issuing = IssuingServiceManager.MyInstance
+        Dim view = issuing.StartTicketsIssuing(Login, Shift, transaction, line)
+        For attempt = 1 To 20
+            issuing.UpdateIssuing(Login, Shift, transaction, view)
+            If view.Status = IssuingStatusEnum.Issued Then Exit For
+        Next
+        Assert.Equal(IssuingStatusEnum.Issued, view.Status)
         Assert.True(Transactions.CloseTransaction(Login, Shift, transaction).Value)
-        Return id
+        ' The encoder wrote the key card's id on the sold line (more-info CTNUM).
+        Dim sold As New GSale.GSOperation
+        Assert.True(New GSale.GSLGlobal().GSL.FindSOperation(line.Id, sold))
+        Dim card As GSale.GSSaleMoreInfo = Nothing
+        Assert.True(sold.FindSSaleMoreInfo(New GBasic.GBString("CTNUM"), New GBasic.GBInteger(1), card))
+        Return card.Info.Value
     End Function
 
     <Fact>
@@ -283,8 +290,14 @@ Public Class CardTests
 
     <Fact>
     Public Sub ACancellationOutOfTheSeasonOrTheCancelPeriodIsRefused()
+        Dim line As ProductOperationView = Nothing
+        Dim sold = SellOnNewCard(soldLine:=line)
+        ' The cancel period is measured from the sale that notes the permission (UPID). Issuing on a
+        ' data carrier notes only the card, so the permission is noted as issuing notes it when it
+        ' hands a permission over (GIssuingService.AddSerialNumberAndUPID).
+        Dim permission = GACPermission.GGACPermission.GetPermissions("1", sold, False).Permissions(0)
+        GIssuingService.MyInstance.AddSerialNumberAndUPID(permission, sold, line)
         Dim transaction = NewTransaction()
-        Dim sold = SellOnNewCard()
         Assert.Equal("The ticket's validity starts before the season.", ValidateCancellation("1-0C0FFEE1", transaction).Message)
         Assert.True(ValidateCancellation(sold, transaction).Value)
         Dim configurator As New Preferences

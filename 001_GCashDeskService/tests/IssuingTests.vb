@@ -84,7 +84,7 @@ Public Class IssuingTests
         Assert.Equal(ControlNumber(texts(0)) + 1, ControlNumber(texts(1)))
         ' Each ticket is a new key card holding its permission (UPID) in the access control.
         Dim encoded = DeviceLines("Printer1").Where(Function(l) l.Contains("'Day pass adult (")).Reverse().Take(2).ToArray()
-        Assert.All(encoded, Sub(l) Assert.Matches("serial=\d+ -> SUPPORT_ADDED$", l))
+        Assert.All(encoded, Sub(l) Assert.Matches("serial=1-\d+ -> SUPPORT_ADDED$", l))
         Assert.Matches("upid=\d+$", DeviceLines("Printer1").Reverse().Skip(1).First())
         Assert.Null(Issuing.StartTicketsIssuing(Login, Shift, transaction, line))
     End Sub

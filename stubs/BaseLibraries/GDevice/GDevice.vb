@@ -377,7 +377,8 @@ Namespace GDevice
             If serial = "" OrElse Not GGDevice.ExtractChipIdAndSerialNumber(serial, chipType, serial) Then
                 serial = If(serial = "", New GBGlobal().GB.InternalRef().ToString("0", CultureInfo.InvariantCulture), serial)
             End If
-            request.SerialNumber.Value = serial
+            ' The sale keeps the card's id ("chip type-serial"), as the access control names it.
+            request.SerialNumber.Value = New GSDControl.DataCarrierIdView(chipType, serial).ToString()
             If chipType = GDeclaration.EChipType.Rfid Then request.RFDataCarrier = New GRFDataCarrier With {.Descriptor = New GRFDataCarrierDescriptor With {.SerialNumber = serial}}
             For Each rticket As GRTicketCode In request.RTicketsCodes
                 If rticket.PermissionUPID <> "" Then Continue For
@@ -392,13 +393,16 @@ Namespace GDevice
         End Sub
 
         ''' <summary>
-        ''' The ticket of a request's ticket code "code usage" (DAY1 is ticket DAY for 1 unit).
+        ''' The ticket of a request's ticket code "code usage" (DAY1 is ticket DAY for 1 unit), whose
+        ''' label the permission takes.
         ''' </summary>
         Private Shared Sub SetTicket(ByVal permission As GSDControl.PermissionView, ByVal ticketCode As String)
             For cut = ticketCode.Length - 1 To 1 Step -1
                 Dim usage As Short
                 If Not Short.TryParse(ticketCode.Substring(cut), NumberStyles.None, CultureInfo.InvariantCulture, usage) Then Exit For
-                If New GData.GTicket().Find(permission.CompanyCode, ticketCode.Substring(0, cut), usage) Then
+                Dim ticket As New GData.GTicket
+                If ticket.Find(permission.CompanyCode, ticketCode.Substring(0, cut), usage) Then
+                    permission.Label = ticket.Label.Value
                     permission.TicketCompanyCode = permission.CompanyCode
                     permission.TicketCode = ticketCode.Substring(0, cut)
                     permission.TicketUsage = usage
