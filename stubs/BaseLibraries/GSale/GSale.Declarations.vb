@@ -13,6 +13,8 @@ Namespace GSale.GDeclaration
         OP_HEADER_COMMAND = 1
         ShOrderWithoutPayment = 1
         MoveToCaddy = 1
+        ''' <summary>The header while it is the last operation: the voucher of the transaction is asked there.</summary>
+        eotaa_Voucher = 1
         ''' <summary>A main sale line.</summary>
         TicketSales = 2
         Sale = 2
@@ -31,7 +33,6 @@ Namespace GSale.GDeclaration
         LinkRefund = 6
         ''' <summary>Order vouchers: sale, link, refund, link refund.</summary>
         Order = 7
-        eotaa_Voucher = 7
         DepositFridge = 8
         FridgeClear = 9
         CANCEL_WITHOUT_REFUND = 10
