@@ -96,4 +96,35 @@ Public Class B2BCustomerTests
         Assert.NotEqual(transaction.Id, Transactions.CreateTransaction(Login, Shift).Id)
     End Sub
 
+    <Fact>
+    Public Sub AClosedSaleMovesToAnotherCustomerWithItsVoucher()
+        Dim sale = CustomerTransaction("ALPINA", "V-1002")
+        SellAtPreferredPrice(sale, "1;DAY;1")
+        Dim onAccount = Payments.GetMandatoryPaymentOperations(Login, Shift, sale)(0)
+        onAccount.Id = Guid.NewGuid().ToString()
+        Transactions.AddPaymentOperation(Login, Shift, sale, onAccount)
+        Transactions.CloseTransaction(Login, Shift, sale)
+        sale = Transactions.GetTransaction(Login, sale.Id)
+
+        Dim current = NewTransaction()
+        Assert.True(Customers.GetTransactionPriceCategoryModificationRight(Login, Shift, sale).Value)
+        Dim types = Customers.GetTransactionB2BCustomerModificationAttributeTypes(Login, Shift, current, sale)
+        Dim bellevue = Customers.GetB2BCustomer(Login, "1;BELLEVUE")
+        Dim chosen = Customers.SetTransactionB2BCustomerModificationAttribute(Login, Shift, current, sale, New AttributeView("B2BCustomer", "", "B2BCustomer", New ListItemView(bellevue.Id, bellevue.StringRepresentation), AttributeViewSource.DeclarationValue))
+        Assert.Equal({"B2BCustomer", "PriceCategory", "Voucher"}, types.Select(Function(t) t.Id))
+        Assert.Equal("Voucher", chosen.Last().Id)
+        Assert.Equal("The voucher number is missing.", Customers.ValidateTransactionB2BCustomerModification(Login, Shift, sale, bellevue, Nothing, "").Message)
+        Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, sale, bellevue, Nothing, "V-2002").Value)
+
+        Dim following = Customers.ModifyTransactionB2BCustomer(Login, Shift, sale, bellevue, Nothing, "V-2002")
+
+        Dim cancelled = Transactions.GetTransaction(Login, current.Id)
+        Assert.Equal(ProductOperationTypeEnum.DeletedProduct, Assert.Single(Transactions.GetProductOperations(Login, Shift, cancelled)).Type)
+        Dim moved = Transactions.GetTransaction(Login, CStr(CInt(following.Id) - 1))
+        Assert.Equal("1;BELLEVUE", moved.B2BCustomerId)
+        Assert.Equal("V-2002", Assert.Single(TransactionData.GetTransactionAttributes(Login, Shift, moved)).Value)
+        Assert.Equal(44.9D, Assert.Single(Transactions.GetProductOperations(Login, Shift, moved)).Amount)
+        Assert.Equal(44.9D, Assert.Single(Transactions.GetPaymentOperations(Login, Shift, moved)).Amount)
+    End Sub
+
 End Class

@@ -702,6 +702,16 @@ Namespace GSale
                 made.Add(line)
             Next
             If made.Count = 0 Then Return Fail("The transaction has no line to cancel", "CancelTransaction", CStr(transactionCode))
+            ' A move to another B2B customer gives the payments back too: the cancellation is settled.
+            If (options And CancelTransactionOptionsEnum.B2B_MODIFICATION) <> 0 Then
+                For Each payment In all.FindAll(Function(o) o.TransactionCode = transactionCode AndAlso IsPaymentOperation(o.OperationType))
+                    Dim line = CopyInto(payment, EOperation.Refund, last.TransactionCode)
+                    line.Amount.Value = -payment.Amount.Value
+                    line.CurrencyAmount.Value = -payment.CurrencyAmount.Value
+                    line.Difference.Value = -payment.Difference.Value
+                    If Not line.AddNew(False) Then Return False
+                Next
+            End If
             If commit Then GStore.Get("GSale").Commit()
             generated = made.ToArray()
             Return True

@@ -238,7 +238,18 @@ Namespace GSale
             Return True
         End Function
 
+        ''' <summary>
+        ''' Writes the operation; one built again from its view is written over the stored one of
+        ''' its key.
+        ''' </summary>
         Public Function Update(Optional ByVal commit As Boolean = True) As Boolean
+            If Not IsStored Then
+                Dim values = Copy()
+                If Not Find(Me) Then Return False
+                For Each field In GetType(GSOperation).GetFields()
+                    field.SetValue(Me, field.GetValue(values))
+                Next
+            End If
             Return Save(commit)
         End Function
 
