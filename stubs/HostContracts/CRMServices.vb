@@ -39,6 +39,7 @@ Namespace Skidata.CRMServices
 
     Public Enum OrderStatusEnum
         Pending
+        Produced
     End Enum
 
     Public Enum OrderFunctionEnum

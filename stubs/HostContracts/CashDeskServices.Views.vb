@@ -219,16 +219,14 @@ Namespace Skidata.CashDeskServices
     Public Class OrderView
         Inherits BaseView
 
-        Public Sub New(id As String, status As String, companyId As String, mainCompanyId As String)
+        Public Sub New(id As String, status As String, b2CCustomerId As String, b2BCustomerId As String)
             MyBase.New(id, id)
             Me.Status = status
-            Me.CompanyId = companyId
-            Me.MainCompanyId = mainCompanyId
+            Me.B2CCustomerId = b2CCustomerId
+            Me.B2BCustomerId = b2BCustomerId
         End Sub
 
         Public Property Status As String
-        Public Property CompanyId As String
-        Public Property MainCompanyId As String
         Public Property B2BCustomerId As String
         Public Property B2CCustomerId As String
     End Class
@@ -236,16 +234,15 @@ Namespace Skidata.CashDeskServices
     Public Class OrderPaymentView
         Inherits BaseView
 
-        Public Sub New(id As String, status As String, companyId As String, mainCompanyId As String)
+        Public Sub New(id As String, status As String, b2CCustomerId As String, b2BCustomerId As String)
             MyBase.New(id, id)
             Me.Status = status
-            Me.CompanyId = companyId
-            Me.MainCompanyId = mainCompanyId
+            Me.B2CCustomerId = b2CCustomerId
+            Me.B2BCustomerId = b2BCustomerId
         End Sub
 
         Public Property Status As String
-        Public Property CompanyId As String
-        Public Property MainCompanyId As String
+        Public Property B2BCustomerId As String
         Public Property B2CCustomerId As String
     End Class
 

@@ -1,7 +1,12 @@
 ' Stand-in for the maker's GCRMService library: the CRM service layer of a cash desk, over the
-' customer server of GGCLient. Before login it needs the customer library started; after login (at
-' a central cash desk) it opens the CRM session of the cashier, which needs the server linked.
+' customer server of GGCLient. Before login it needs the customer library started, and it registers
+' with the host's CRM managers the services that show the server's customers, families, orders and
+' order payments; after login (at a central cash desk) it opens the CRM session of the cashier,
+' which needs the server linked.
 Imports GBasic
+Imports GGCLient
+Imports Skidata.CRMServices
+Imports Skidata.Services
 
 Namespace GCRMService
 
@@ -15,6 +20,11 @@ Namespace GCRMService
         Public Property UserId As String = ""
 
         Public Function InitBeforeLogin_ForCashDeskUsing() As Boolean
+            If Not _initBeforeLogin Then
+                B2CCustomerServiceManager.MyInstance.RegisteredServices.Add(New GB2CCustomerCRMService)
+                FamilyServiceManager.MyInstance.RegisteredServices.Add(New GFamilyCRMService)
+                OrderServiceManager.MyInstance.RegisteredServices.Add(New GOrderCRMService)
+            End If
             _initBeforeLogin = True
             Return True
         End Function
@@ -25,10 +35,71 @@ Namespace GCRMService
                 gb.Error.InitWithString("CRM service: no login", GBasic.GDeclaration.EErrorLevel.error, "GGCRMService", "InitAfterLogin_ForCashDeskUsing", userId)
                 Return False
             End If
-            If Not New GGCLient.GGCGlobal().GGC.Reconnect() Then Return False
+            If Not New GGCGlobal().GGC.Reconnect() Then Return False
             Me.CompanyId = companyId
             Me.UserId = userId
             Return True
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The clients of the server ("company;code"): name, address, contract customer, family.
+    ''' </summary>
+    Friend Class GB2CCustomerCRMService
+        Inherits CRMService
+
+        Public Overrides Function GetFullView(ByVal login As LoginView, ByVal id As String) As BaseView
+            Dim client As New GClient
+            If Not New GGCGlobal().GGC.FindClient(GGBasic.GetCompanyCodeFromId(id), GGBasic.GetCodeFromId(id), client) Then Return Nothing
+            Return New B2CCustomerView With {.Id = id, .StringRepresentation = Trim(client.SurName.Value & " " & client.Name.Value),
+                .InternalReference = client.Code.Value, .Address1 = client.Address1.Value, .Address2 = client.Address2.Value,
+                .Address3 = client.Address3.Value, .ZipCode = client.PostCode.Value, .Town = client.Town.Value,
+                .B2BCustomerId = If(client.ContractCustomer_Code.Value = "", Nothing, GGBasic.FormatId(client.ContractCustomer_CompanyCode, client.ContractCustomer_Code)),
+                .FamilyId = If(client.Family_Code.Value = "", Nothing, GGBasic.FormatId(client.CompanyCode, client.Family_Code))}
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The families of the server ("company;code").
+    ''' </summary>
+    Friend Class GFamilyCRMService
+        Inherits CRMService
+
+        Public Overrides Function GetFullView(ByVal login As LoginView, ByVal id As String) As BaseView
+            Dim family As New GFamily
+            If Not family.Find(GGBasic.GetCompanyCodeFromId(id), GGBasic.GetCodeFromId(id)) Then Return Nothing
+            Return New FamilyView With {.Id = id, .Name = family.Name.Value, .StringRepresentation = family.Name.Value}
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The orders and order payments of the server, by the ids the cash desk gives them
+    ''' ("kind;status>company;code", GMOrder): Pending and InProgress stand for the work tables not
+    ''' produced yet, Produced and Validated for the others.
+    ''' </summary>
+    Friend Class GOrderCRMService
+        Inherits CRMService
+
+        Public Overrides Function GetFullView(ByVal login As LoginView, ByVal id As String) As BaseView
+            Dim status As GMOrder.StatusEnum
+            Dim kind As GMOrder.TypeEnum
+            If Not [Enum].TryParse(GGBasic.GetParentCodeFromId(id).Value, status) OrElse Not [Enum].TryParse(GGBasic.GetParentCompanyCodeFromId(id).Value, kind) Then Return Nothing
+            Dim produced = status = GMOrder.StatusEnum.Produced OrElse status = GMOrder.StatusEnum.Validated
+            Dim companyCode = GGBasic.GetChildCompanyCodeFromId(id)
+            Dim code = GGBasic.GetChildCodeFromId(id)
+            If kind = GMOrder.TypeEnum.Payment Then
+                Dim payment As New GPaymentOrder
+                If Not payment.Find(If(produced, GDeclaration.EPaymentOrderWorkTable.Validated, GDeclaration.EPaymentOrderWorkTable.InProgress), companyCode, code) Then Return Nothing
+                Return New OrderPaymentView With {.Id = id, .StringRepresentation = code.Value, .B2CCustomerId = ClientId(payment.CompanyCode, payment.Client_Code),
+                    .Status = If(payment.WorkTable = GDeclaration.EPaymentOrderWorkTable.InProgress, OrderStatusEnum.Pending, OrderStatusEnum.Produced)}
+            End If
+            Dim order As New GOrder
+            If Not order.Find(If(produced, GDeclaration.EOrderWorkTable.Validated, GDeclaration.EOrderWorkTable.InProgress), companyCode, code) Then Return Nothing
+            Return New OrderView With {.Id = id, .StringRepresentation = code.Value, .B2CCustomerId = ClientId(order.CompanyCode, order.Client_Code)}
+        End Function
+
+        Private Shared Function ClientId(ByVal companyCode As GBString, ByVal code As GBString) As String
+            Return If(code.Value = "", Nothing, GGBasic.FormatId(companyCode, code))
         End Function
     End Class
 

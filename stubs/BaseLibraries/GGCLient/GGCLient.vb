@@ -1,8 +1,8 @@
 ' Stand-in for the maker's GGCLient library: the customer server (CRM) seen from the cash desk.
-' Customers, their badges and miles, the orders and quotes with their lines, line more-infos and
-' payments are records of the store "GGCLient" (one table a record class), opened at Init and
-' written back on commit. The server can go down (ServerDown): the link notices it at the next
-' call, and Reconnect or TestConnection(True) finds it again.
+' Customers, their families, badges and miles, the orders and quotes with their lines, line
+' more-infos and payments are records of the store "GGCLient" (one table a record class), opened at
+' Init and written back on commit. The server can go down (ServerDown): the link notices it at the
+' next call, and Reconnect or TestConnection(True) finds it again.
 Imports System.Data
 Imports System.IO
 Imports GBasic
@@ -271,6 +271,7 @@ Namespace GGCLient
         Public ClientType As New GBString
         Public ContractCustomer_CompanyCode As New GBString
         Public ContractCustomer_Code As New GBString
+        Public Family_Code As New GBString
 
         ''' <summary>
         ''' The badge the caller works with (not stored).
@@ -297,6 +298,20 @@ Namespace GGCLient
         ''' </summary>
         Public Function GetMilesAmountBeforeDate(ByVal before As GBDate) As Integer
             Return GMileHisto.Total(CompanyCode, Code, before.Value)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A family of clients (GClient.Family_Code).
+    ''' </summary>
+    Public Class GFamily
+        Inherits GGCRecord
+        Public CompanyCode As New GBString
+        Public Code As New GBString
+        Public Name As New GBString
+
+        Public Function Find(ByVal companyCode As GBString, ByVal code As GBString) As Boolean
+            Return FindWith("CompanyCode", companyCode, "Code", code)
         End Function
     End Class
 
@@ -667,14 +682,15 @@ Namespace GGCLient
 
     ''' <summary>
     ''' The states and kinds of orders, as they stand in order ids (parent company code: the
-    ''' kind, parent code: the state).
+    ''' kind, parent code: the state). An order not produced yet is pending (in progress), one
+    ''' produced is validated: the names of a state are one number.
     ''' </summary>
     Public Class GMOrder
         Public Enum StatusEnum
             Pending = 0
+            InProgress = 0
             Produced = 1
-            InProgress = 2
-            Validated = 3
+            Validated = 1
         End Enum
 
         Public Enum TypeEnum

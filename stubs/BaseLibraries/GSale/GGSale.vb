@@ -137,7 +137,7 @@ Namespace GSale
 
         Public Function IsPaymentOperation(ByVal type As EOperation) As Boolean
             Select Case type
-                Case EOperation.Payment, EOperation.Refund, EOperation.CreditCard, EOperation.eoINVOICE, EOperation.CashMovement
+                Case EOperation.Payment, EOperation.Refund, EOperation.eoINVOICE, EOperation.CashMovement
                     Return True
             End Select
             Return False

@@ -43,11 +43,12 @@ Namespace GSale.GDeclaration
         ShClosePayment = 12
         OP_CUSTOMERAMOUNT = 12
         eoPAIDIN = 12
+        ''' <summary>A payment the order feature books for an order (in its credit payment type).</summary>
+        CreditCard = 12
         Refund = 13
         ShClosePaymentAY = 13
         OP_SELLERAMOUNT = 13
         Reversal = 13
-        CreditCard = 14
         eoINVOICE = 15
         CashMovement = 16
         DEBIT_SALE = 17
