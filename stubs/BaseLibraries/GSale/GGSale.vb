@@ -23,6 +23,7 @@ Namespace GSale
     End Class
 
     Public Class GGSale
+        Implements GBasic.IServerManager
         Private _cashState As New GSCashState
         Private _opened As Boolean
         Private _inTransaction As Boolean
@@ -70,14 +71,26 @@ Namespace GSale
             Return True
         End Function
 
-        Public Function IsConnected() As Boolean
+        Public ReadOnly Property IsConnected As Boolean Implements GBasic.IServerManager.IsConnected
+            Get
+                Return _opened
+            End Get
+        End Property
+
+        Public ReadOnly Property Name As String Implements GBasic.IServerManager.Name
+            Get
+                Return "GSale"
+            End Get
+        End Property
+
+        Public Function TestConnection(ByVal updateStatus As Boolean) As Boolean Implements GBasic.IServerManager.TestConnection
             Return _opened
         End Function
 
         ''' <summary>
         ''' Reads the journal again (outside a transaction) and the current shift from it.
         ''' </summary>
-        Public Function Reconnect() As Boolean
+        Public Function Reconnect() As Boolean Implements GBasic.IServerManager.Reconnect
             If _inTransaction Then Return Fail("A transaction is open", "Reconnect")
             Dim current = _cashState
             If Not Init() Then Return False
