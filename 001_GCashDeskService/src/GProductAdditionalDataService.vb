@@ -1800,6 +1800,8 @@ Public Class GProductAdditionalDataService
 
             For Each val As String In productOperation.SourceParameterIds
                 If val = "ProductAttributesModification" Then
+                    productOperation.SourceParameterIds = Array.FindAll(productOperation.SourceParameterIds, Function(p) p <> val)
+                    Exit For
                 End If
             Next
 

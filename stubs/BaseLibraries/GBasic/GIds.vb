@@ -16,7 +16,7 @@ Namespace GBasic
         ''' <summary>
         ''' FormatId(code), (companyCode, code), (companyCode, code, unit), (parentCompany, parentCode,
         ''' childCompany, childCode) or (parentCompany, parentCode, parentUnit, childCompany, childCode,
-        ''' childUnit).
+        ''' childUnit). The id of nothing (every part empty) is empty.
         ''' </summary>
         Public Shared Function FormatId(ByVal ParamArray parts() As Object) As String
             Select Case parts.Length
@@ -29,6 +29,7 @@ Namespace GBasic
                     For i = 0 To parts.Length - 1
                         texts(i) = If(parts(i) Is Nothing, "", parts(i).ToString())
                     Next
+                    If Array.TrueForAll(texts, Function(t) t = "") Then Return ""
                     Return String.Join(PartSeparator, texts)
             End Select
         End Function

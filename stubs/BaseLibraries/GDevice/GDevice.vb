@@ -61,12 +61,15 @@ Namespace GDevice.GDeclaration
         VirtualCard = 3
     End Enum
 
+    ''' <summary>
+    ''' What a support is printed for: a sale is issued on paper, a cancellation on a ticket.
+    ''' </summary>
     Public Enum SupportTypeEnum
         ISSUING = 0
+        Paper = 0
         CANCELLATION = 1
+        Ticket = 1
         Card = 2
-        Paper = 3
-        Ticket = 4
     End Enum
 
     Public Enum MediaTypeEnum
