@@ -42,7 +42,7 @@ Namespace GInventoryService
 
     ''' <summary>
     ''' An action of a pad button: the definition named by a user tag, with the reference ids the
-    ''' tag's value lists (separated by ";").
+    ''' tag's value lists (separated by ","; an id holds ";" between its parts).
     ''' </summary>
     Public Class GAction
         Inherits GRecord
@@ -78,7 +78,7 @@ Namespace GInventoryService
         Public Shared Function GetGAction(ByVal tag As String, ByVal value As String) As GAction
             Dim action = Definition(tag)
             If action Is Nothing Then Return Nothing
-            For Each id In If(value, "").Split(";"c)
+            For Each id In If(value, "").Split(","c)
                 If id.Trim() <> "" Then action.ReferenceIds.Add(id.Trim())
             Next
             Return action
