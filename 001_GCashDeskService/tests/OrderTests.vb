@@ -87,6 +87,24 @@ Public Class OrderTests
     End Sub
 
     <Fact>
+    Public Sub TheOrderVouchersOfASaleTurnIntoTheProductsTheyStandFor()
+        Dim transaction = NewTransaction()
+        Dim voucher = NewLine("1;DAY;1")
+        voucher.OrderVoucher = True
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, voucher).Value)
+        Dim before = Transactions.GetTransaction(Login, transaction.Id).Amount
+
+        Assert.True(Transactions.UpdateShiftFromOrderVoucher(Login, Shift, transaction).Value)
+
+        Dim lines = Transactions.GetProductOperations(Login, Shift, transaction)
+        Assert.Equal(0D, before)
+        Assert.Equal({True, False}, lines.Select(Function(l) l.OrderVoucher).ToArray())
+        Assert.Equal("1;DAY;1", lines(1).ProductId)
+        Assert.Equal(49.9D, Transactions.GetTransaction(Login, transaction.Id).Amount)
+        Pay(transaction, 49.9D)
+    End Sub
+
+    <Fact>
     Public Sub OrdersQuotesAndOrderPaymentsAreLookedUpWithTheirState()
         Dim order = Orders.GetOrder(Login, PendingId(GGCLient.GMOrder.TypeEnum.Sale, "O101"))
         Dim quote = Orders.GetOrder(Login, PendingId(GGCLient.GMOrder.TypeEnum.Sale, "Q200"))

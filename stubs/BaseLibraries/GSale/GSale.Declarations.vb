@@ -93,13 +93,13 @@ Namespace GSale.GDeclaration
         eAll = 0
         ffsofro_All = 0
         AllOperations = 0
-        IncludeAllInsertOperation = 0
         modeLastAccessed = 0
         CenterCashStateOrLockKeyOrTransactionNumberRotationOrTerminalCashStateChangeNumberOrTransactionCode = 0
         ''' <summary>Every operation, last first.</summary>
         Descending = 1
         ''' <summary>The product lines only (no header, payment or note).</summary>
         OnlySOperations = 2
+        IncludeAllInsertOperation = 2
         SOTM_Normal = 2
         ONLY_PRINTING = 2
         ''' <summary>Cancellations and the lines that carry errors.</summary>
