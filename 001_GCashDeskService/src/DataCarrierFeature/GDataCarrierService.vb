@@ -531,7 +531,7 @@ Public Class GDataCarrierService : Inherits Skidata.CashDeskServices.DataCarrier
 
                         ' Only a credit-point ticket can carry a miles discount. Any other ticket
                         ' yields no line.
-                        Dim creditTicket As GTicket = GetGTicket(GGBasic.GetCodeFromId(productOperation.PriceCategoryId).Value, FormatId(debitParameter.DebitTicketCompanyCode, debitParameter.DebitTicketCode, debitParameter.DebitTicketMinUnit))
+                        Dim creditTicket As GTicket = GetGTicket(productOperation.PriceCategoryId, FormatId(debitParameter.DebitTicketCompanyCode, debitParameter.DebitTicketCode, debitParameter.DebitTicketMinUnit))
 
                         If Not creditTicket Is Nothing AndAlso creditTicket.PriceMode = GData.GDeclaration.ETicketPriceMode.CreditPoint Then
 
