@@ -78,6 +78,19 @@ Public Class B2BCustomerTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderCapturedForACustomerHasItsNumberForVoucher()
+        Dim transaction = NewTransaction()
+        Customers.SetTransactionB2BCustomer(Login, Shift, transaction, Nothing, Customers.GetB2BCustomer(Login, "1;ALPINA"))
+        transaction.OrderId = "Sale;" & GGCLient.GMOrder.StatusEnum.Pending.ToString() & ">1;O101"
+
+        Dim type = Assert.Single(TransactionData.GetTransactionAttributeTypes(Login, Shift, transaction))
+
+        Assert.Equal("O101", type.DefaultValue)
+        Assert.Equal(AttributeValueRestrictionsEnum.ReadOnly, type.AttributeValueRestrictions)
+        Customers.SetTransactionB2BCustomer(Login, Shift, transaction, Nothing, Nothing)
+    End Sub
+
+    <Fact>
     Public Sub ACustomerSaleCarriesItsVoucherAndContractPriceAndGoesOnAccount()
         Dim transaction = CustomerTransaction("ALPINA", "V-1001")
         Dim line = SellAtPreferredPrice(transaction, "1;DAY;1")
