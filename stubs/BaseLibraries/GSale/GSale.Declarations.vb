@@ -13,7 +13,7 @@ Namespace GSale.GDeclaration
         OP_HEADER_COMMAND = 1
         ShOrderWithoutPayment = 1
         MoveToCaddy = 1
-        ''' <summary>The header while it is the last operation: the voucher of the transaction is asked there.</summary>
+        ''' <summary>The header while it is the last one: the transaction's voucher is asked there.</summary>
         eotaa_Voucher = 1
         ''' <summary>A main sale line.</summary>
         TicketSales = 2
@@ -43,7 +43,7 @@ Namespace GSale.GDeclaration
         ShClosePayment = 12
         OP_CUSTOMERAMOUNT = 12
         eoPAIDIN = 12
-        ''' <summary>A payment the order feature books for an order (in its credit payment type).</summary>
+        ''' <summary>A payment the order feature books for an order.</summary>
         CreditCard = 12
         Refund = 13
         ShClosePaymentAY = 13
