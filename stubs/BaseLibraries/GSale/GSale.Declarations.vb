@@ -13,6 +13,8 @@ Namespace GSale.GDeclaration
         OP_HEADER_COMMAND = 1
         ShOrderWithoutPayment = 1
         MoveToCaddy = 1
+        ''' <summary>The header while it is the last one: the transaction's voucher is asked there.</summary>
+        eotaa_Voucher = 1
         ''' <summary>A main sale line.</summary>
         TicketSales = 2
         Sale = 2
@@ -31,7 +33,6 @@ Namespace GSale.GDeclaration
         LinkRefund = 6
         ''' <summary>Order vouchers: sale, link, refund, link refund.</summary>
         Order = 7
-        eotaa_Voucher = 7
         DepositFridge = 8
         FridgeClear = 9
         CANCEL_WITHOUT_REFUND = 10
@@ -42,11 +43,12 @@ Namespace GSale.GDeclaration
         ShClosePayment = 12
         OP_CUSTOMERAMOUNT = 12
         eoPAIDIN = 12
+        ''' <summary>A payment the order feature books for an order.</summary>
+        CreditCard = 12
         Refund = 13
         ShClosePaymentAY = 13
         OP_SELLERAMOUNT = 13
         Reversal = 13
-        CreditCard = 14
         eoINVOICE = 15
         CashMovement = 16
         DEBIT_SALE = 17
