@@ -31,7 +31,7 @@ Public Class ActionPadTests
         Dim actions = Pads.GetActionInfos(Login.GetServicesLogin(), "Passes", tags)
 
         Assert.Equal({ActionPadActionEnum.ChangeToCustomer, ActionPadActionEnum.AddTicketList}, actions.Select(Function(a) a.Action).ToArray())
-        Assert.Equal({"1;ALPINA", "1;BELLEVUE"}, actions(0).ReferenceIds.OrderBy(Function(id) id))
+        Assert.Equal({"1;ALPINA", "1;BELLEVUE", "1;SKISCHOOL", "1;TOURS"}, actions(0).ReferenceIds.OrderBy(Function(id) id))
         Assert.Equal(Enumerable.Range(1, 6).Select(Function(unit) "1;DAYC;" & unit), actions(1).ReferenceIds)
         Assert.Equal("Add the passes", actions(1).StringRepresentation)
     End Sub

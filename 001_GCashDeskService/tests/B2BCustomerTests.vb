@@ -47,7 +47,7 @@ Public Class B2BCustomerTests
         Dim transaction = NewTransaction()
         Dim offered = Customers.GetB2BCustomers(Login, Shift, transaction, Nothing)
 
-        Assert.Equal({"1;ALPINA", "1;BELLEVUE"}, offered.Select(Function(c) c.Id).OrderBy(Function(id) id))
+        Assert.Equal({"1;ALPINA", "1;BELLEVUE", "1;SKISCHOOL", "1;TOURS"}, offered.Select(Function(c) c.Id).OrderBy(Function(id) id))
         Assert.Equal("Hotel Alpina", Customers.GetB2BCustomer(Login, "1;ALPINA").StringRepresentation)
         Assert.True(Customers.GetB2BCustomerRight(Login, Shift, transaction, B2BCustomerFunctionEnum.SaleToContractCustomer).Value)
     End Sub

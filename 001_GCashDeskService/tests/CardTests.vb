@@ -381,12 +381,12 @@ Public Class CardTests
 
         Dim membership = Read("1-0C11E1A2").DataCarrier
         Dim line = NewLine("1;DAY;1")
-        line.B2CCustomerId = "1;C101"
+        line.B2CCustomerId = "1;C111"
         Assert.True(Cards.UpdateProductOperationFromDataCarrier(Login, Shift, transaction, line, membership).Value)
 
         Assert.Equal(membership.Id, line.DataCarrierId)
         Dim deposit = Assert.Single(Cards.GetProductOperationsFromDataCarrier(Login, Shift, transaction, line, membership))
-        Assert.Equal({"1;KEYCARD;1", "1;C101", membership.Id}, {deposit.ProductId, deposit.B2CCustomerId, deposit.DataCarrierId})
+        Assert.Equal({"1;KEYCARD;1", "1;C111", membership.Id}, {deposit.ProductId, deposit.B2CCustomerId, deposit.DataCarrierId})
     End Sub
 
     <Fact>

@@ -139,8 +139,8 @@ Public Class ReportTests
         SaleWithCancellation()
         Dim text = Report("DummyCancellationsId")
 
-        Assert.Equal("Valley station desk 1", Assert.Single(Rows(text, "CashDesk"))("Label"))
-        Assert.Equal({"Public", "Groups"}, Rows(text, "PriceCategory").Select(Function(r) r("Label")))
+        Assert.Equal({"Valley station desk 1", "Valley head office"}, Rows(text, "CashDesk").Select(Function(r) r("Label")))
+        Assert.Equal({"Public", "Groups", "Miles"}, Rows(text, "PriceCategory").Select(Function(r) r("Label")))
         Assert.Empty(Rows(text, "SOperation"))
     End Sub
 
@@ -227,7 +227,7 @@ Public Class ReportTests
         Dim text = Report("DummyAttributeReportId")
 
         Assert.Equal("Attribute report", Field(text, "== AttributeReport"))
-        Assert.Equal({"PUBLIC", "GROUP"}, Rows(text, "PriceGroup").Select(Function(r) r("Code")))
+        Assert.Equal({"PUBLIC", "GROUP", "MILES"}, Rows(text, "PriceGroup").Select(Function(r) r("Code")))
     End Sub
 
     <Fact>
