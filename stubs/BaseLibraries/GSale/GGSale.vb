@@ -137,11 +137,19 @@ Namespace GSale
         End Sub
 
         ''' <summary>
-        ''' Runs SQL on the journal: the journal is no database, so this fails.
+        ''' Runs SQL on the journal (GSale.Query.vb): its rows and their count.
         ''' </summary>
         Public Function ExecuteQueryWithResult(ByVal sql As String, ByRef result As DAO.Recordset, ByRef count As Integer) As Boolean
             count = 0
-            Return Fail("SQL does not run on this sale journal", "ExecuteQueryWithResult", sql)
+            Dim rows As System.Data.DataTable
+            Try
+                rows = Query(sql)
+            Catch ex As Exception
+                Return Fail(ex.Message, "ExecuteQueryWithResult", sql)
+            End Try
+            result = New DAO.Recordset(rows)
+            count = rows.Rows.Count
+            Return True
         End Function
 
 #End Region
