@@ -219,13 +219,22 @@ Public Class ReportTests
     End Sub
 
     ''' <summary>
-    ''' Its rows come from a query the journal runs through DAO, which the stand-in journal does
-    ''' not run: the report keeps its price categories.
+    ''' Its rows come from the journal's query (SQL run through DAO): the child pass carries the
+    ''' company's report attribute GUEST, sold here with two values.
     ''' </summary>
     <Fact>
-    Public Sub TheAttributeReportComesWithThePriceCategories()
+    Public Sub TheAttributeReportSumsTheSalesOfEachAttributeValue()
+        Dim transaction = NewTransaction()
+        For Each guest In {"Bellevue", "Chalet", "Bellevue"}
+            Dim line = Sell(transaction, "1;DAYC;1")
+            Dim attribute As New AttributeView(Guid.NewGuid().ToString(), "1;GUEST", "1;GUEST", guest, AttributeViewSource.DeclarationValue)
+            Assert.True(ProductAdditionalDataServiceManager.MyInstance.AddProductAttribute(Login, Shift, transaction, line, 1, attribute).Value)
+        Next
+        Pay(transaction, 104.79D)
+
         Dim text = Report("DummyAttributeReportId")
 
+        Assert.Equal({"DAYC1 Bellevue 2 69.86", "DAYC1 Chalet 1 34.93"}, Rows(text, "SalesReport").Select(Function(r) r("Ticket") & " " & r("MoreInfoValue") & " " & r("Quantity") & " " & r("Amount")))
         Assert.Equal("Attribute report", Field(text, "== AttributeReport"))
         Assert.Equal({"PUBLIC", "GROUP", "MILES"}, Rows(text, "PriceGroup").Select(Function(r) r("Code")))
     End Sub
