@@ -45,10 +45,9 @@ Public Class CardTests
     ''' encoder hands the permission to the access control and the sale notes the card and the
     ''' permission id. Returns the card's id.
     ''' </summary>
-    Private Function SellOnNewCard(Optional ByVal productId As String = "1;DAY;1", Optional ByRef soldLine As ProductOperationView = Nothing) As String
+    Private Function SellOnNewCard(Optional ByVal productId As String = "1;DAY;1") As String
         Dim transaction = NewTransaction()
         Dim line = Sell(transaction, productId)
-        soldLine = line
         Dim additional = ProductAdditionalDataServiceManager.MyInstance
         Dim media = additional.GetProductMedia(Login, Shift, transaction, line)
         Assert.True(additional.SetProductMedium(Login, Shift, transaction, line, New AttributeView(media.Id, media.Id, media.Id, media.DefaultValue, AttributeViewSource.DeclarationValue)).Value)
@@ -119,9 +118,12 @@ Public Class CardTests
         Assert.Contains("Permission=Day pass adult | ValidityStartDate=" & Date.Today.ToString("d"), features)
         Assert.Contains("Table SaleOperation (1 rows)", sales)
         Assert.Contains("ProductLabel=Day pass adult", sales)
+        ' The permission's sales history finds the sale by the permission id (UPID) that issuing noted.
+        Dim application = Me.Application(card, "AccessControl")
+        Dim permissionSales = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, Me.Permission(card))(1)
+        Assert.Contains("Table SaleOperation (1 rows)", Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, Me.Permission(card), permissionSales).Render())
 
         card = Read("1-04A1B2C3").DataCarrier
-        Dim application = Me.Application(card, "AccessControl")
         Dim permission = Me.Permission(card)
         reports = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, permission)
         Dim permissionFeatures = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, permission, reports(0)).Render()
@@ -290,13 +292,7 @@ Public Class CardTests
 
     <Fact>
     Public Sub ACancellationOutOfTheSeasonOrTheCancelPeriodIsRefused()
-        Dim line As ProductOperationView = Nothing
-        Dim sold = SellOnNewCard(soldLine:=line)
-        ' The cancel period is measured from the sale that notes the permission (UPID). Issuing on a
-        ' data carrier notes only the card, so the permission is noted as issuing notes it when it
-        ' hands a permission over (GIssuingService.AddSerialNumberAndUPID).
-        Dim permission = GACPermission.GGACPermission.GetPermissions("1", sold, False).Permissions(0)
-        GIssuingService.MyInstance.AddSerialNumberAndUPID(permission, sold, line)
+        Dim sold = SellOnNewCard()
         Dim transaction = NewTransaction()
         Assert.Equal("The ticket's validity starts before the season.", ValidateCancellation("1-0C0FFEE1", transaction).Message)
         Assert.True(ValidateCancellation(sold, transaction).Value)
