@@ -375,14 +375,18 @@ Public Class CardTests
         Assert.True(Cards.UpdateTransactionFromDataCarrier(Login, Shift, transaction, Nothing, Nothing).Value)
         Assert.Null(transaction.DataCarrierId)
 
+        ' The membership card offers its price group GROUP only, where the deposit has its price.
         Dim membership = Read("1-0C11E1A2").DataCarrier
-        Dim line = NewLine("1;DAY;1")
+        Dim line = NewLine("1;DAY;1", "1;GROUP")
         line.B2CCustomerId = "1;C111"
         Assert.True(Cards.UpdateProductOperationFromDataCarrier(Login, Shift, transaction, line, membership).Value)
 
         Assert.Equal(membership.Id, line.DataCarrierId)
         Dim deposit = Assert.Single(Cards.GetProductOperationsFromDataCarrier(Login, Shift, transaction, line, membership))
-        Assert.Equal({"1;KEYCARD;1", "1;C111", membership.Id}, {deposit.ProductId, deposit.B2CCustomerId, deposit.DataCarrierId})
+        Assert.Equal({"1;KEYCARD;1", "1;GROUP", "1;C111", membership.Id}, {deposit.ProductId, deposit.PriceCategoryId, deposit.B2CCustomerId, deposit.DataCarrierId})
+        Assert.Equal(5D, deposit.Amount)
+        deposit.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.ValidateProductOperation(Login, Shift, transaction, deposit).Value)
     End Sub
 
     <Fact>

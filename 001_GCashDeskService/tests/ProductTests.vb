@@ -42,7 +42,7 @@ Public Class ProductTests
         Assert.Equal("1;LIFT", Products.GetPreferredProductCategory(Login, Shift, _transaction, Choice()).Id)
         Assert.True(Products.ValidateProductCategory(Login, Shift, _transaction, Choice(), Products.GetProductCategory(Login, "1;LIFT")).Value)
         Assert.Equal(12, Products.GetProducts(Login, Shift, _transaction, Choice()).Length)
-        Assert.Equal(6, Products.GetProducts(Login, Shift, _transaction, Choice("1;GROUP")).Length)
+        Assert.Equal(7, Products.GetProducts(Login, Shift, _transaction, Choice("1;GROUP")).Length) ' 6 day passes and the key-card deposit
         Assert.NotNull(Products.GetPreferredProduct(Login, Shift, _transaction, Choice("1;GROUP")))
         Dim product = Products.GetProduct(Login, "1;DAY;3")
         Assert.Equal("Day pass adult - 3", product.StringRepresentation)
