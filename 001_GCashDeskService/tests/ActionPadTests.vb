@@ -36,4 +36,14 @@ Public Class ActionPadTests
         Assert.Equal("Add the passes", actions(1).StringRepresentation)
     End Sub
 
+    <Fact>
+    Public Sub AShortcutButtonShowsEachKeyWithItsLabel()
+        Dim tags As New StringDictionary From {{"Shortcut", "Q,7"}}
+
+        Dim action = Pads.GetActionInfos(Login.GetServicesLogin(), "Keys", tags).Single()
+
+        Assert.Equal(ActionPadActionEnum.Key, action.Action)
+        Assert.Equal({"Q (Q)", "7 (7)"}, action.ReferenceIds)
+    End Sub
+
 End Class

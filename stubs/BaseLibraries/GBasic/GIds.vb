@@ -291,14 +291,14 @@ Namespace GBasic
 
     Public Class GKeyboardKey
         Public Label As String = ""
-        Public UnicodeKey As Integer
+        Public UnicodeKey As Char
 
         ''' <summary>
         ''' The key of a keyboard shortcut text ("F5", "A"); Nothing when the text names no key.
         ''' </summary>
         Public Shared Function GetKeyboardKeyFromKey(ByVal key As String) As GKeyboardKey
             If String.IsNullOrEmpty(key) Then Return Nothing
-            Return New GKeyboardKey With {.Label = key, .UnicodeKey = AscW(key(0))}
+            Return New GKeyboardKey With {.Label = key, .UnicodeKey = key(0)}
         End Function
     End Class
 
