@@ -126,6 +126,15 @@ Public Class ShiftTests
     End Sub
 
     <Fact>
+    Public Sub TheAmountFieldIsEmptiedOnlyWhileTheAmountIsIndifferent()
+        Dim filter = Shifts.GetShiftFilter(Login, "TransactionFilter")
+        Dim restrictions = Function(indifferent As Boolean) Shifts.SetShiftFilterAttribute(Login, Shift, filter, New AttributeView("IndifferentTransactionAmount", "", "IndifferentTransactionAmount", indifferent, AttributeViewSource.DeclarationValue)).Single().AttributeValueRestrictions
+
+        Assert.NotEqual(restrictions(False), restrictions(True))
+        Assert.Equal(AttributeValueRestrictionsEnum.EMPTY, restrictions(True))
+    End Sub
+
+    <Fact>
     Public Sub APastTransactionIsCancelledIntoTheCurrentOne()
         Dim past = NewTransaction()
         Dim sold = Sell(past, "1;DAY;1")

@@ -379,7 +379,6 @@ Namespace Skidata.Services
 
     <Flags>
     Public Enum AttributeValueRestrictionsEnum
-        EMPTY = 0
         NORESTRICTIONS = 0
         cNotConstrained = 0
         Variable = 0
@@ -401,6 +400,7 @@ Namespace Skidata.Services
         CASHIER_ACCESS_ONLY = 512
         FROM_CONTINGENT = 1024
         YELLOW_RESTRICTION = 2048
+        EMPTY = 4096
     End Enum
 
     Public Enum NumericAttributeTypeEnum
