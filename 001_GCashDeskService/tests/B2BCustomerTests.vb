@@ -140,4 +140,18 @@ Public Class B2BCustomerTests
         Assert.Equal(44.9D, Assert.Single(Transactions.GetPaymentOperations(Login, Shift, moved)).Amount)
     End Sub
 
+    <Fact>
+    Public Sub AClosedSaleMayMoveToThePublicPriceCategory()
+        Dim sale = CustomerTransaction("ALPINA", "V-3001")
+        SellAtPreferredPrice(sale, "1;DAY;1")
+        Dim onAccount = Payments.GetMandatoryPaymentOperations(Login, Shift, sale)(0)
+        onAccount.Id = Guid.NewGuid().ToString()
+        Transactions.AddPaymentOperation(Login, Shift, sale, onAccount)
+        Transactions.CloseTransaction(Login, Shift, sale)
+        NewTransaction()
+        Dim publicCategory = Products.GetPriceCategories(Login, Shift, sale, Nothing).Single(Function(c) c.Id = "1;PUBLIC")
+
+        Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, Transactions.GetTransaction(Login, sale.Id), Customers.GetB2BCustomer(Login, "1;ALPINA"), publicCategory, "V-3001").Value)
+    End Sub
+
 End Class

@@ -268,6 +268,23 @@ Public Class CardTests
         Pay(transaction, 49.9D)
     End Sub
 
+    <Fact>
+    Public Sub AReloadOfAPermissionWithoutLinkedTicketsHasItsPrice()
+        Dim transaction = NewTransaction()
+        Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
+        Dim card = Read("1-0E1F2A3B").DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim sixDays = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application).Single(Function(p) p.StringRepresentation = "6-day pass adult")
+        Dim reloading = Cards.GetPermissionActions(Login, Shift, transaction, line, card, application, sixDays).Single(Function(a) a.Id = "Reloading")
+        Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, transaction, line, card, application, sixDays, reloading)
+
+        Dim reload = Cards.GetProductOperationsFromPermissionAction(Login, Shift, transaction, line, card, application, sixDays, reloading, Defaults(types)).Single()
+
+        Assert.Equal("94.80 EUR", types.Single(Function(t) t.Id = "UnitPrice").DefaultValue)
+        reload.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.ValidateProductOperation(Login, Shift, transaction, reload).Value)
+    End Sub
+
     ''' <summary>
     ''' The configurator's preferences, as the host's configurator plug-in gives them.
     ''' </summary>

@@ -155,15 +155,14 @@ Namespace GData
 
         ''' <summary>
         ''' The price of a ticket with its mandatory linked tickets of the group (each times its
-        ''' quantity, free ones left out), and the ticket's own price. False when the ticket has no
-        ''' mandatory link in the group or a price is missing.
+        ''' quantity, free ones left out), and the ticket's own price; a ticket without links has its
+        ''' own price. False when a price is missing.
         ''' </summary>
         Public Function FindPriceWithDateWithLinkTicket(ByVal ticket As GTicket, ByVal usage As Short, ByVal currencyCode As Object, ByVal [date] As GBDate,
                                                         ByRef price As GBDouble, ByRef ownPrice As GBDouble) As Boolean
             If price Is Nothing Then price = New GBDouble
             If ownPrice Is Nothing Then ownPrice = New GBDouble
             Dim links = ticket.Links(Code.Value).Where(Function(l) l.LinkType = ELinkTicketType.Mandatory).ToList()
-            If links.Count = 0 Then Return NotFound("Linked tickets of " & ticket.Code.Value)
             Dim own As New GBDouble
             If Not FindPriceWithDate(ticket, usage, currencyCode, [date], own, False) Then Return False
             Dim total = own.Value
