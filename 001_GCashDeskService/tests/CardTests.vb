@@ -206,6 +206,14 @@ Public Class CardTests
         Assert.Equal("Recycled cards: 1." & vbCrLf & vbCrLf & "Read the card again on Key card.", Cards.PerformDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling, {medium}).Message)
 
         Assert.Null(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application))
+    End Sub
+
+    <Fact>
+    Public Sub BulkRecyclingRecyclesTheCardsInTheEncodersFeeder()
+        Dim media = Cards.GetRecyclingMedia(Login, Shift, Nothing, Nothing)
+        Dim medium As New AttributeView(media.Id, "", media.Id, media.List(0), AttributeViewSource.DeclarationValue)
+
+        Assert.Equal("Recycled cards: 3.", Cards.RecycleDataCarriers(Login, Shift, Nothing, Nothing, medium).Message)
         Assert.Equal("Recycled cards: 0.", Cards.RecycleDataCarriers(Login, Shift, Nothing, Nothing, medium).Message)
     End Sub
 

@@ -9,7 +9,8 @@
 ' NextFailureText).
 ' Settings: [Devices] TouchScreen, Display, DisplayMessage, InvoicePrinter, CashDrawer,
 ' FiscalDevice, FiscalDeviceId, FiscalChannel; [Printers] <local code>=Name;TypeCode;Type;
-' DistantCode;Connection.
+' DistantCode;Connection; [Feeders] <local code>=the cards in the encoder's feeder, which a bulk
+' recycling erases.
 Imports System.Collections.Generic
 Imports System.Globalization
 Imports System.IO
@@ -171,6 +172,7 @@ Namespace GDevice
         Private Shared ReadOnly _inProcess As New List(Of GRequest)
         Private Shared ReadOnly _paused As New HashSet(Of Short)
         Private Shared ReadOnly _printers As New Dictionary(Of Short, GPrinter)
+        Private Shared ReadOnly _feeders As New Dictionary(Of Short, Queue(Of String))
 
         Public ReadOnly Property FiscalDevice As New GFiscalDevice
 
@@ -311,6 +313,18 @@ Namespace GDevice
             End SyncLock
         End Sub
 
+        ''' <summary>
+        ''' The cards in the feeder of an encoder, from [Feeders] &lt;local code&gt;=card ids
+        ''' ("chip type-serial") separated by ",".
+        ''' </summary>
+        Private Shared Function Feeder(ByVal localPrinterCode As Short) As Queue(Of String)
+            If Not _feeders.ContainsKey(localPrinterCode) Then
+                Dim cards = New GBGlobal().GB.Setting("Feeders", localPrinterCode.ToString(CultureInfo.InvariantCulture), "")
+                _feeders(localPrinterCode) = New Queue(Of String)(cards.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
+            End If
+            Return _feeders(localPrinterCode)
+        End Function
+
         Friend Shared Function IsInProcess(ByVal request As GRequest) As Boolean
             SyncLock _inProcess
                 Return _inProcess.Exists(Function(r) r.IsRequest(request))
@@ -357,6 +371,14 @@ Namespace GDevice
                     request.NumberOfPrinted = 1
                     request.Status = GDeclaration.ERequestStatus.Done
                 Else
+                    ' Bulk recycling: every card of the encoder's feeder, until it is empty.
+                    Dim feeder = GGDevice.Feeder(request.LocalPrinterCode)
+                    While feeder.Count > 0
+                        request.SerialNumber.Value = feeder.Dequeue()
+                        request.RRecycledKeycards.Add(request.SerialNumber.Value)
+                        Recycled(request)
+                        request.NumberOfPrinted += 1
+                    End While
                     request.Status = GDeclaration.ERequestStatus.FeederEmpty
                 End If
             Else
