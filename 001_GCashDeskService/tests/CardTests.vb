@@ -396,6 +396,22 @@ Public Class CardTests
     End Sub
 
     <Fact>
+    Public Sub TheCustomerOfACardShowsItsFeaturesAndRides()
+        Dim card = Read("1-0C11E1A1").DataCarrier
+        Dim application = Me.Application(card, "B2CCustomersAndLoyalty")
+        Dim customer = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application)(0)
+        Dim reports = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, customer)
+
+        Dim features = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, customer, reports(0)).Render()
+        Dim rides = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, customer, reports(1)).Render()
+
+        Assert.Contains("Customer=Lena Berg | Address= | ZipCode= | Town=Valley | B2BCustomer=SKISCHOOL", features)
+        Assert.Contains("Card=1-0C11E1A1 | CardType=HomeMiles", features)
+        Assert.Contains("Table Rides (1 rows)", rides)
+        Assert.Contains("Card=1-0C11E1A1 | Date=2026-12-02 10:05:00 | Location=Valley gondola", rides)
+    End Sub
+
+    <Fact>
     Public Sub AMilesCardGoesOnTheSaleAndAnUnpaidMembershipCardAddsItsDeposit()
         Dim transaction = NewTransaction()
         Dim miles = Read("1-0C11E1A1").DataCarrier

@@ -2,7 +2,13 @@
 ' customer server of GGCLient. Before login it needs the customer library started, and it registers
 ' with the host's CRM managers the services that show the server's customers, families, orders and
 ' order payments; after login (at a central cash desk) it opens the CRM session of the cashier,
-' which needs the server linked.
+' which needs the server linked. The customer reports (features, use history, miles history) are
+' report documents over the server's data: the customer, its cards, their rides at the access
+' control and its miles.
+Imports System.Collections.Generic
+Imports System.Data
+Imports System.Linq
+Imports CrystalDecisions.CrystalReports.Engine
 Imports GBasic
 Imports GGCLient
 Imports Skidata.CRMServices
@@ -56,6 +62,78 @@ Namespace GCRMService
                 .Address3 = client.Address3.Value, .ZipCode = client.PostCode.Value, .Town = client.Town.Value,
                 .B2BCustomerId = If(client.ContractCustomer_Code.Value = "", Nothing, GGBasic.FormatId(client.ContractCustomer_CompanyCode, client.ContractCustomer_Code)),
                 .FamilyId = If(client.Family_Code.Value = "", Nothing, GGBasic.FormatId(client.CompanyCode, client.Family_Code))}
+        End Function
+
+        Public Overrides Function GetShortView(ByVal login As LoginView, ByVal id As String) As ShortView
+            Dim client = FindClient(id)
+            If client Is Nothing Then Return Nothing
+            Return New ShortView(id, client.Code.Value, Trim(client.SurName.Value & " " & client.Name.Value))
+        End Function
+
+        ''' <summary>
+        ''' The customer's features: name, address, contract customer, family, miles, and its cards.
+        ''' </summary>
+        Public Overrides Function GetReportSheet(ByVal login As LoginView, ByVal b2CCustomerId As String) As ReportDocument
+            Dim client = FindClient(b2CCustomerId)
+            If client Is Nothing Then Return Nothing
+            Return Report("Customer features", client, Table("Cards", {"Card", "CardType", "EndValidityDate", "Recycled"},
+                From badge In GBadgeHisto.FindAll(client.CompanyCode, client.Code) Select New Object() {badge.NumBadge.Value, badge.CardType, badge.EndValidityDate.Value, Not badge.CauseDate.DateIsNull()}))
+        End Function
+
+        ''' <summary>
+        ''' The rides of the customer's cards at the access control, by date.
+        ''' </summary>
+        Public Overrides Function GetRideHistoryReport(ByVal login As LoginView, ByVal b2CCustomer As ShortView) As ReportDocument
+            Dim client = If(b2CCustomer Is Nothing, Nothing, FindClient(b2CCustomer.Id))
+            If client Is Nothing Then Return Nothing
+            Call New GSDControl.GSDGlobal().GGSDC.EnsureInit()
+            Return Report("Use history", client, Table("Rides", {"Card", "Date", "Location", "Operation"},
+                From badge In GBadgeHisto.FindAll(client.CompanyCode, client.Code), ride In GSDControl.GRideView.FindAll(New GSDControl.DataCarrierIdView(badge.NumBadge.Value).SerialNumber)
+                Order By ride.RideDate Select New Object() {badge.NumBadge.Value, ride.RideDate, ride.Location, ride.Operation}))
+        End Function
+
+        ''' <summary>
+        ''' The miles credited and spent by the customer, by date.
+        ''' </summary>
+        Public Overrides Function GetMilesHistoryReport(ByVal login As LoginView, ByVal b2CCustomer As ShortView) As ReportDocument
+            Dim client = If(b2CCustomer Is Nothing, Nothing, FindClient(b2CCustomer.Id))
+            If client Is Nothing Then Return Nothing
+            Return Report("Miles history", client, Table("Miles", {"Date", "Label", "Quantity"},
+                From miles In GMileHisto.FindAll(client.CompanyCode, client.Code) Order By miles.OperationDate.Value Select New Object() {miles.OperationDate.Value, miles.Label.Value, miles.Quantity}))
+        End Function
+
+        ''' <summary>
+        ''' The client of a customer id ("company;code"); Nothing when the server has none.
+        ''' </summary>
+        Private Shared Function FindClient(ByVal id As String) As GClient
+            Dim client As New GClient
+            Return If(New GGCGlobal().GGC.FindClient(GGBasic.GetCompanyCodeFromId(id), GGBasic.GetCodeFromId(id), client), client, Nothing)
+        End Function
+
+        ''' <summary>
+        ''' A report of the customer (table Customer) and of the rows of a table about it.
+        ''' </summary>
+        Private Shared Function Report(ByVal title As String, ByVal client As GClient, ByVal rows As DataTable) As ReportDocument
+            Dim result As New ReportDocument
+            result.SummaryInfo.ReportTitle = title
+            Dim data As New DataSet
+            data.Tables.Add(Table("Customer", {"Customer", "Address", "ZipCode", "Town", "B2BCustomer", "Family", "Miles"},
+                {New Object() {Trim(client.SurName.Value & " " & client.Name.Value), client.Address1.Value, client.PostCode.Value, client.Town.Value,
+                               client.ContractCustomer_Code.Value, client.Family_Code.Value, client.GetMilesAmount()}}))
+            data.Tables.Add(rows)
+            result.SetDataSource(data)
+            Return result
+        End Function
+
+        Private Shared Function Table(ByVal name As String, ByVal columns As String(), ByVal rows As IEnumerable(Of Object())) As DataTable
+            Dim result As New DataTable(name)
+            For Each column In columns
+                result.Columns.Add(column, GetType(Object))
+            Next
+            For Each row In rows
+                result.Rows.Add(row)
+            Next
+            Return result
         End Function
     End Class
 

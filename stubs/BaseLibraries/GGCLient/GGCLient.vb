@@ -354,6 +354,15 @@ Namespace GGCLient
         End Function
 
         ''' <summary>
+        ''' The badges given to a client.
+        ''' </summary>
+        Friend Shared Function FindAll(ByVal companyCode As GBString, ByVal clientCode As GBString) As List(Of GBadgeHisto)
+            Dim probe As New GBadgeHisto
+            If Not probe.Linked("FindAll") Then Return New List(Of GBadgeHisto)
+            Return probe.StoreFindAll(Of GBadgeHisto)("CompanyCode", companyCode, "Client_Code", clientCode)
+        End Function
+
+        ''' <summary>
         ''' The badge was taken back: it is no more valid from now on.
         ''' </summary>
         Public Function Recycle(ByVal commit As Boolean) As Boolean
@@ -386,6 +395,15 @@ Namespace GGCLient
 
         Public Function Add(ByVal commit As Boolean) As Boolean
             Return Insert(commit)
+        End Function
+
+        ''' <summary>
+        ''' The miles history of a client.
+        ''' </summary>
+        Friend Shared Function FindAll(ByVal companyCode As GBString, ByVal clientCode As GBString) As List(Of GMileHisto)
+            Dim probe As New GMileHisto
+            If Not probe.Linked("FindAll") Then Return New List(Of GMileHisto)
+            Return probe.StoreFindAll(Of GMileHisto)("CompanyCode", companyCode, "ClientCode", clientCode)
         End Function
 
         Friend Shared Function Total(ByVal companyCode As GBString, ByVal clientCode As GBString, ByVal before As Date) As Integer
