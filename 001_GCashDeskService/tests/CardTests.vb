@@ -208,6 +208,14 @@ Public Class CardTests
         Assert.Equal("Recycled cards: 1." & vbCrLf & vbCrLf & "Read the card again on Key card.", Cards.PerformDataCarrierAction(Login, Shift, Nothing, Nothing, card, recycling, {medium}).Message)
 
         Assert.Null(Cards.GetPermissions(Login, Shift, Nothing, Nothing, Read(card.Id).DataCarrier, application))
+    End Sub
+
+    <Fact>
+    Public Sub BulkRecyclingRecyclesTheCardsInTheEncodersFeeder()
+        Dim media = Cards.GetRecyclingMedia(Login, Shift, Nothing, Nothing)
+        Dim medium As New AttributeView(media.Id, "", media.Id, media.List(0), AttributeViewSource.DeclarationValue)
+
+        Assert.Equal("Recycled cards: 3.", Cards.RecycleDataCarriers(Login, Shift, Nothing, Nothing, medium).Message)
         Assert.Equal("Recycled cards: 0.", Cards.RecycleDataCarriers(Login, Shift, Nothing, Nothing, medium).Message)
     End Sub
 
@@ -268,6 +276,23 @@ Public Class CardTests
         payLater.Id = Guid.NewGuid().ToString()
         Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, payLater).Value)
         Pay(transaction, 49.9D)
+    End Sub
+
+    <Fact>
+    Public Sub AReloadOfAPermissionWithoutLinkedTicketsHasItsPrice()
+        Dim transaction = NewTransaction()
+        Dim line As New ProductOperationView With {.ValidityStartDate = Date.Today}
+        Dim card = Read("1-0E1F2A3B").DataCarrier
+        Dim application = Me.Application(card, "AccessControl")
+        Dim sixDays = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application).Single(Function(p) p.StringRepresentation = "6-day pass adult")
+        Dim reloading = Cards.GetPermissionActions(Login, Shift, transaction, line, card, application, sixDays).Single(Function(a) a.Id = "Reloading")
+        Dim types = Cards.GetPermissionActionAttributeTypes(Login, Shift, transaction, line, card, application, sixDays, reloading)
+
+        Dim reload = Cards.GetProductOperationsFromPermissionAction(Login, Shift, transaction, line, card, application, sixDays, reloading, Defaults(types)).Single()
+
+        Assert.Equal("94.80 EUR", types.Single(Function(t) t.Id = "UnitPrice").DefaultValue)
+        reload.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.ValidateProductOperation(Login, Shift, transaction, reload).Value)
     End Sub
 
     ''' <summary>
@@ -364,6 +389,22 @@ Public Class CardTests
         Dim resetting = Cards.GetApplicationActions(Login, Shift, Nothing, Nothing, card, application).Last()
         Assert.Equal("Reset the customer", resetting.StringRepresentation)
         Assert.Equal("Not yet implemented.", Cards.ValidateApplicationAction(Login, Shift, Nothing, Nothing, card, application, resetting).Message)
+    End Sub
+
+    <Fact>
+    Public Sub TheCustomerOfACardShowsItsFeaturesAndRides()
+        Dim card = Read("1-0C11E1A1").DataCarrier
+        Dim application = Me.Application(card, "B2CCustomersAndLoyalty")
+        Dim customer = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application)(0)
+        Dim reports = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, customer)
+
+        Dim features = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, customer, reports(0)).Render()
+        Dim rides = Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, customer, reports(1)).Render()
+
+        Assert.Contains("Customer=Lena Berg | Address= | ZipCode= | Town=Valley | B2BCustomer=SKISCHOOL", features)
+        Assert.Contains("Card=1-0C11E1A1 | CardType=HomeMiles", features)
+        Assert.Contains("Table Rides (1 rows)", rides)
+        Assert.Contains("Card=1-0C11E1A1 | Date=2026-12-02 10:05:00 | Location=Valley gondola", rides)
     End Sub
 
     <Fact>
