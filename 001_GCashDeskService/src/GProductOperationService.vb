@@ -522,7 +522,7 @@ Public Class GProductOperationService
         If Not (_availableProductCategoriesByPriceCategory.ContainsKey(productOperation.PriceCategoryId)) OrElse
            (Not (_preferredProductCategoryByPriceCategory.ContainsKey(productOperation.PriceCategoryId))) Then
 
-            InitProductsForPriceCategory(login, productOperation)
+            InitProductCategoriesForPriceGroup(login, shift, transaction, productOperation)
 
         End If
 

@@ -54,6 +54,12 @@ Public Class ProductTests
     End Sub
 
     <Fact>
+    Public Sub ThePreferredProductCategoryIsFoundBeforeTheCategoryList()
+        Assert.True(OpenCurrentShift().Value)
+        Assert.Equal("1;LIFT", Products.GetPreferredProductCategory(Login, Shift, _transaction, Choice("1;GROUP")).Id)
+    End Sub
+
+    <Fact>
     Public Sub ValidityAndConsumerCategoriesFollowTheProductsOfTheChoice()
         Dim validities = Products.GetValidityCategories(Login, Shift, _transaction, Choice(productCategory:="1;LIFT"))
         Assert.Equal(6, validities.Length)
