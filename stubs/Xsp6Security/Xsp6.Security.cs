@@ -1,6 +1,7 @@
-// Xsp6.Security, for the copy of Debian's xsp4 4.2 that start.sh runs on Mono 6: the TLS types xsp4
-// was built against, which Mono no longer ships (only xsp4's https path uses them, and here it
-// refuses), and the other Mono.Security types xsp4 uses, forwarded to Mono.Security.
+// Stand-in for Mono.Security as the copy of Debian's xsp4 4.2 that start.sh runs on Mono 6 sees
+// it: the TLS types xsp4 was built against, which Mono no longer ships (only xsp4's https path
+// uses them, and here it refuses), and the other Mono.Security types xsp4 uses, forwarded to
+// Mono.Security.
 using System;
 using System.IO;
 using System.Reflection;
