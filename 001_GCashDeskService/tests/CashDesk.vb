@@ -32,13 +32,10 @@ Public Module CashDesk
         If _started Then Return
         Folder = Path.Combine(Path.GetTempPath(), "cashdesk-" & Guid.NewGuid().ToString("N"))
         CopyFolder(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example"), Folder)
-        ' The copy's season lasts at least half a year from today, so that the tests do not depend on
-        ' the day they run, and the company mails to the run's SMTP receiver.
+        ' The company mails to the run's SMTP receiver.
         Dim dataFile = Path.Combine(Folder, "data", "GData.xml")
-        Dim seasonEnd = Date.Today.AddDays(180).ToString("yyyy-MM-dd")
         SmtpReceiver.Start()
-        Dim data = Text.RegularExpressions.Regex.Replace(System.IO.File.ReadAllText(dataFile), "<EndDate>(\d{4}-\d\d-\d\d)", Function(m) "<EndDate>" & If(m.Groups(1).Value < seasonEnd, seasonEnd, m.Groups(1).Value))
-        System.IO.File.WriteAllText(dataFile, data.Replace("<MailServerPort>2525<", "<MailServerPort>" & SmtpReceiver.Port & "<"))
+        System.IO.File.WriteAllText(dataFile, System.IO.File.ReadAllText(dataFile).Replace("<MailServerPort>2525<", "<MailServerPort>" & SmtpReceiver.Port & "<"))
         Environment.SetEnvironmentVariable("G7INI", Path.Combine(Folder, "G7.ini"))
         SplashResult = GGCashDeskService.MyInstance.InitForSplashScreen()
         LoginInitResult = GGCashDeskService.MyInstance.InitForLogin()
