@@ -127,12 +127,13 @@ Public Module CashDesk
 End Module
 
 ''' <summary>
-''' Runs the shutdown collection after the others: it disposes the cash desk they share.
+''' Runs the shutdown collection after the others: it disposes the cash desk they share; before it,
+''' the master data collection, which changes a price the others sell at.
 ''' </summary>
 Public Class ShutdownLast
     Implements ITestCollectionOrderer
 
     Public Function OrderTestCollections(ByVal testCollections As IEnumerable(Of ITestCollection)) As IEnumerable(Of ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
-        Return testCollections.OrderBy(Function(c) c.DisplayName.Contains("Shutdown"))
+        Return testCollections.OrderBy(Function(c) c.DisplayName.Contains("Shutdown")).ThenBy(Function(c) c.DisplayName.Contains("MasterData"))
     End Function
 End Class

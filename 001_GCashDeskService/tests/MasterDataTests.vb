@@ -1,8 +1,8 @@
-Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' The master data the head office sends to the desk (job 4).
+''' The master data the head office sends to the desk (job 4). It changes a price, so its
+''' collection runs after the others but the shutdown (see ShutdownLast).
 ''' </summary>
 Public Class MasterDataTests
 
@@ -11,16 +11,14 @@ Public Class MasterDataTests
     End Sub
 
     <Fact>
-    Public Sub TheMasterDataSentByTheHeadOfficeIsReceivedIntoTheLocalData()
+    Public Sub TheHeadOfficesPriceReachesTheSale()
         Dim desk = GGCashDeskService.MyInstance
-        Dim sent = Path.Combine(Folder, "master", "GD", "GDPrices.xml")
 
         Assert.True(desk.CheckReceiveGD(Login))
         Dim received = desk.ReceiveGD(Login)
 
         Assert.True(received.Value, received.Message)
-        Assert.Equal(File.ReadAllText(sent), File.ReadAllText(Path.Combine(Folder, "run", "local", "data", "GDPrices.xml")))
-        Assert.EndsWith("taken #GD GDPrices.xml into " & Path.Combine(Folder, "run", "local", "data"), DeviceLines("Transmission").Last())
+        Assert.Equal(52D, NewLine("1;DAY;1").UnitPrice)
     End Sub
 
 End Class

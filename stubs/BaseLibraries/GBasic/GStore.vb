@@ -96,6 +96,25 @@ Namespace GBasic
         End Sub
 
         ''' <summary>
+        ''' Takes in the rows of data received from the head office: a row replaces the rows of its
+        ''' table with the same key (the primary key its schema names); the file is written.
+        ''' </summary>
+        Public Sub Receive(ByVal received As DataSet)
+            SyncLock SyncRoot
+                For Each source As DataTable In received.Tables
+                    Dim target = Table(source.TableName, (From c As DataColumn In source.Columns Select c.ColumnName).ToArray())
+                    For Each row As DataRow In source.Rows
+                        For Each old In target.Select().Where(Function(r) source.PrimaryKey.All(Function(k) r(k.ColumnName).Equals(row(k)))).ToList()
+                            old.Delete()
+                        Next
+                        target.ImportRow(row)
+                    Next
+                Next
+                Commit()
+            End SyncLock
+        End Sub
+
+        ''' <summary>
         ''' Drops what was written since the last commit.
         ''' </summary>
         Public Sub Rollback()

@@ -1,9 +1,10 @@
 ' Stand-in for the maker's GTransmission library: the cash desk receives the master cash desk's
 ' data over the network. Here the master drops its files in a folder ([Transmission] ReceiveFolder,
 ' one subfolder a model, e.g. GD for model #GD). CheckReceive fetches them into the local pending
-' folder <GLocalPath>\Transmission\<model>, ReceiveLocal copies them into the local data folder
-' ([Transmission] LocalFolder, by default <GLocalPath>\data); each step is written to
-' <GLocalPath>\Devices\Transmission.txt.
+' folder <GLocalPath>\Transmission\<model>, ReceiveLocal takes them into the store of the data
+' library each file is for (its root element, e.g. GData), which the library reads; each step is
+' written to <GLocalPath>\Devices\Transmission.txt.
+Imports System.Data
 Imports System.IO
 
 Namespace GTransmission.GDeclaration
@@ -144,18 +145,18 @@ Namespace GTransmission
         End Function
 
         ''' <summary>
-        ''' Copies the pending files into the local data folder and empties the pending folder.
+        ''' Takes the pending files into the stores of their data libraries and empties the pending
+        ''' folder.
         ''' </summary>
         Public Function ReceiveLocal(ByVal progress As Object, ByVal silent As Boolean) As Boolean
             If Not IsLocalDataAvailable() Then Return GGTransmission.Fail("No data received", "ReceiveLocal", Code)
-            Dim target = GGTransmission.Setting("LocalFolder")
-            If target = "" Then target = Path.Combine(GDevice.GDeviceFiles.LocalPath(), "data")
             Try
-                Directory.CreateDirectory(target)
                 For Each file In Directory.GetFiles(PendingFolder)
-                    IO.File.Copy(file, Path.Combine(target, Path.GetFileName(file)), True)
+                    Dim received As New DataSet
+                    received.ReadXml(file, XmlReadMode.ReadSchema)
+                    GBasic.GStore.Get(received.DataSetName).Receive(received)
                     IO.File.Delete(file)
-                    GDevice.GDeviceFiles.AppendLine("Transmission", "taken " & Code & " " & Path.GetFileName(file) & " into " & target)
+                    GDevice.GDeviceFiles.AppendLine("Transmission", "taken " & Code & " " & Path.GetFileName(file) & " into " & received.DataSetName)
                 Next
             Catch ex As IOException
                 Return GGTransmission.Fail(ex.Message, "ReceiveLocal", Code)
