@@ -1341,8 +1341,8 @@ Public Class GShiftService
 
          For Each operation As GSale.GSOperation In operations
 
-            ' Headers, prices and payments are not products and are not checked.
-            If operation.OperationType = GSale.GDeclaration.EOperation.MTRANSACT OrElse operation.OperationType = GSale.GDeclaration.EOperation.PRICE OrElse operation.OperationType = GSale.GDeclaration.EOperation.PAYMENT Then
+            ' Headers, prices, payments and refunds (change) are not products and are not checked.
+            If operation.OperationType = GSale.GDeclaration.EOperation.MTRANSACT OrElse operation.OperationType = GSale.GDeclaration.EOperation.PRICE OrElse operation.OperationType = GSale.GDeclaration.EOperation.PAYMENT OrElse operation.OperationType = GSale.GDeclaration.EOperation.Refund Then
                Continue For
             End If
 

@@ -158,4 +158,20 @@ Public Class ShiftTests
         Assert.True(Shifts.GetShiftRight(Login, Shift, ShiftFunctionEnum.SAdjAddDate).Value)
     End Sub
 
+    <Fact>
+    Public Sub APastSaleWithChangeGivenBackIsCancelledButNotTheTransactionOfItsCancellation()
+        Dim past = NewTransaction()
+        Sell(past, "1;DAY;1")
+        Pay(past, 50D, Cash)
+        Pay(past, -0.1D, Cash)
+        Dim current = NewTransaction()
+        Assert.True(Shifts.ValidateCancelTransaction(Login, Shift, current, past).Value)
+        Shifts.CancelTransaction(Login, Shift, current, past, TransactionCancellationModeEnum.NOPRINT_WITHOPERATION)
+        Pay(current, -49.9D, Cash)
+
+        Dim again = Shifts.ValidateCancelTransaction(Login, Shift, NewTransaction(), current)
+
+        Assert.Equal("A transaction with cancelled products cannot be cancelled.", again.Message)
+    End Sub
+
 End Class

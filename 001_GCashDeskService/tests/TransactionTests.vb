@@ -172,4 +172,19 @@ Public Class TransactionTests
         Pay(transaction, 9.9D)
     End Sub
 
+    <Fact>
+    Public Sub ACancellationLineIsNotCancelledAgain()
+        Dim transaction = NewTransaction()
+        Dim line = NewLine("1;DAY;1")
+        line.Quantity = 2
+        line.Amount = 99.8D
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, line).Value)
+        Dim cancellation = Assert.Single(Transactions.CancelProductOperation(Login, Shift, transaction, line, ProductCancellationModeEnum.Financial))
+
+        Dim again = Transactions.ValidateCancelProductOperation(Login, Shift, transaction, cancellation, ProductCancellationModeEnum.Financial)
+
+        Assert.Equal("A cancellation cannot be cancelled.", again.Message)
+        Assert.Equal(0D, Transactions.GetTransaction(Login, transaction.Id).Amount)
+    End Sub
+
 End Class

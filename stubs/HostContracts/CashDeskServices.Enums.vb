@@ -85,13 +85,13 @@ Namespace Skidata.CashDeskServices
         Sales = 0
         Product = 0
         Add = 0
+        AddedProduct = 0
         Cancellation = 1
+        DeletedProduct = 1
         Cancel = 1
         Reloading = 2
         Refund = 3
         BasketRefund = 4
-        DeletedProduct = 5
-        AddedProduct = 6
     End Enum
 
     Public Enum ProductOperationDeletionModeEnum
