@@ -174,4 +174,28 @@ Public Class ShiftTests
         Assert.Equal("A transaction with cancelled products cannot be cancelled.", again.Message)
     End Sub
 
+    <Fact>
+    Public Sub RemovingAdjustmentsMadeInTheEmptyLastTransactionDropsTheirLines()
+        Dim sale = NewTransaction()
+        Pay(sale, Sell(sale, "1;DAYC;1").Amount)
+        Dim empty = NewTransaction()
+        Dim closed = Shift
+        Assert.True(Shifts.CloseShift(Login, closed, True).Value)
+        Assert.True(OpenCurrentShift().Value)
+        Dim cashier As New LoginView With {.LoginMode = LoginModeEnum.CASHIER, .CompanyId = "1", .UserId = Login.UserId, .UserPassword = Login.UserPassword, .SaleProfileId = Login.SaleProfileId}
+        Try
+            Assert.True(Shifts.OpenShift(cashier, closed).Value)
+            Dim adjustment = Transactions.CreateTransaction(cashier, closed)
+            Transactions.AddProductOperation(cashier, closed, adjustment, NewLine("1;DAY;2"))
+
+            Assert.True(Shifts.RemoveAdjustments(Login, closed).Value)
+
+            Assert.Equal(empty.Id, adjustment.Id)
+            Assert.Empty(Transactions.GetProductOperations(Login, closed, adjustment))
+            Assert.Single(Transactions.GetProductOperations(Login, closed, sale))
+        Finally
+            Assert.True(OpenCurrentShift().Value)
+        End Try
+    End Sub
+
 End Class

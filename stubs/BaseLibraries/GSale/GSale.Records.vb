@@ -229,10 +229,11 @@ Namespace GSale
                 InternalRef = If(GSL.FindLastOperation(CompanyCode.Value, SCashState_InternalRef.Value, last), last.InternalRef, 0) + 1
             End If
             If Not Add(commit) Then Return False
-            ' Until the shift is adjusted, the next transaction would be its first adjustment.
-            If current AndAlso OperationType = EOperation.Transaction AndAlso (cashState.Status And ECashStateStatus.SHIFT_ADJUSTED) = 0 AndAlso
-               cashState.FirstAdjustTransaction <= TransactionCode Then
-                cashState.FirstAdjustTransaction = TransactionCode + 1
+            ' Until the shift is adjusted, the next transaction would be its first adjustment; the
+            ' cash desk takes an empty last transaction again, so that one until it holds a line.
+            Dim nextTransaction = TransactionCode + If(OperationType = EOperation.Transaction, 0, 1)
+            If current AndAlso (cashState.Status And ECashStateStatus.SHIFT_ADJUSTED) = 0 AndAlso cashState.FirstAdjustTransaction < nextTransaction Then
+                cashState.FirstAdjustTransaction = nextTransaction
                 If cashState.IsStored Then Return cashState.Save(commit)
             End If
             Return True
