@@ -31,4 +31,23 @@ Public Class MilesTests
         Assert.True(Transactions.CloseTransaction(Login, Shift, transaction).Value)
     End Sub
 
+    <Fact>
+    Public Sub TheMilesADiscountSpendsAreTakenFromTheCardsCustomer()
+        Dim customer As New GGCLient.GClient With {.CompanyCode = New GBasic.GBString("1"), .Code = New GBasic.GBString("C110")}
+        Dim before = customer.GetMilesAmount()
+        Dim transaction = NewTransaction()
+        Assert.True(DataCarrierServiceManager.MyInstance.UpdateTransactionFromDataCarrier(Login, Shift, transaction, Nothing, New DataCarrierView("1-0C11E1A1", "1-0C11E1A1")).Value)
+        Sell(transaction, "1;DAY;1")
+        Sell(transaction, "1;DAY;1")
+        Dim discount = Transactions.GetTransactionDiscountProductOperation(Login, Shift, transaction, New ProductOperationView With {.PriceCategoryId = "1;MILES", .ValidityStartDate = Date.Today})
+        discount.Id = Guid.NewGuid().ToString()
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, discount).Value)
+        Pay(transaction, 39.8D)
+
+        Assert.True(Transactions.CloseTransaction(Login, Shift, transaction).Value)
+
+        Assert.Equal({1200D, -60D}, {discount.VariableValue, discount.Amount})
+        Assert.Equal(before - 1200 + 100, customer.GetMilesAmount())
+    End Sub
+
 End Class

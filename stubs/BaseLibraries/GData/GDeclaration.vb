@@ -119,7 +119,7 @@ Namespace GData.GDeclaration
     End Enum
 
     Public Enum ECardType
-        ctNumericAndLCDTicket = 0
+        ctNumericAndLCDTicket = 4
         LoyaltyCard = 1
         HomeMiles = 2
         ctB2CMembership = 3

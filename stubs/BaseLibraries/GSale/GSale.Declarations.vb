@@ -18,6 +18,8 @@ Namespace GSale.GDeclaration
         ''' <summary>A main sale line.</summary>
         TicketSales = 2
         Sale = 2
+        ''' <summary>A line that spends miles is a sale line; Refundment is its refund.</summary>
+        Debit = 2
         ''' <summary>A line sold with a main line (MainInternalRef).</summary>
         LinkSales = 3
         PartialSale = 3
@@ -52,7 +54,6 @@ Namespace GSale.GDeclaration
         eoINVOICE = 15
         CashMovement = 16
         DEBIT_SALE = 17
-        Debit = 17
         SERVICE_SALE = 18
         GOODS_SALE = 19
         RENEWAL = 20
