@@ -82,4 +82,20 @@ Public Class StockTests
         Pay(transaction, Transactions.GetTransaction(Login, transaction.Id).Amount)
     End Sub
 
+    <Fact>
+    Public Sub AnOrderVoucherTurnedIntoItsProductsTakesThemOutOfStockOnce()
+        Dim transaction = NewTransaction()
+        Dim before = Level()
+        Dim voucher = NewLine(KeptInStock)
+        voucher.OrderVoucher = True
+        voucher.Quantity = 3
+        voucher.Amount = 104.79D
+        Assert.True(Transactions.AddProductOperation(Login, Shift, transaction, voucher).Value)
+
+        Assert.True(Transactions.UpdateShiftFromOrderVoucher(Login, Shift, transaction).Value)
+
+        Assert.Equal(before - 3, Level())
+        Pay(transaction, 104.79D)
+    End Sub
+
 End Class

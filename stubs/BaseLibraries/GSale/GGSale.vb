@@ -748,6 +748,8 @@ Namespace GSale
                 End Select
                 If IsCancelOperation(type) AndAlso Not withRefunds Then Continue For
                 Dim line = CopyInto(voucher, type, voucher.TransactionCode)
+                ' The line stands for the voucher: what the voucher took out of stock is not taken again.
+                line.IsAlreadyStored.Value = voucher.IsAlreadyStored.Value
                 If Not newRefs.TryGetValue(voucher.MainInternalRef, line.MainInternalRef) Then line.MainInternalRef = 0
                 If Not line.AddNew(commit) Then Return False
                 newRefs(voucher.InternalRef) = line.InternalRef
