@@ -408,6 +408,18 @@ Public Class CardTests
     End Sub
 
     <Fact>
+    Public Sub AMilesTicketCardOffersTheMilesHistoryOfItsCustomer()
+        Dim card = Read("1-0C11E1A3").DataCarrier
+        Dim application = Me.Application(card, "B2CCustomersAndLoyalty")
+        Dim loyalty = Cards.GetPermissions(Login, Shift, Nothing, Nothing, card, application).Last()
+        Assert.Equal("Loyalty miles: Valley miles ticket", loyalty.StringRepresentation)
+        Dim reports = Cards.GetPermissionReports(Login, Shift, Nothing, Nothing, card, application, loyalty)
+        Assert.Equal("Miles history", reports.Single().StringRepresentation)
+
+        Assert.Contains("Label=Welcome miles | Quantity=400", Cards.GetPermissionReportDocument(Login, Shift, Nothing, Nothing, card, application, loyalty, reports(0)).Render())
+    End Sub
+
+    <Fact>
     Public Sub AMilesCardGoesOnTheSaleAndAnUnpaidMembershipCardAddsItsDeposit()
         Dim transaction = NewTransaction()
         Dim miles = Read("1-0C11E1A1").DataCarrier

@@ -200,13 +200,13 @@ Public Class IssuingTests
 
         Assert.True(issuingService.InitPhotoControlQueue().Value)
 
-        Dim copy = Path.Combine(Folder, "run", "shared", "Photo", "Control", "CD1_7_20270430.jpg")
+        ' The queue is emptied before the copy: the pending file goes once the copy is done.
         For attempt = 1 To 300
-            If File.Exists(copy) AndAlso issuingService.CountPendingPhotoControl = 0 Then Exit For
+            If Not File.Exists(Path.Combine(pending, "CD1_7_20270430.jpg")) Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        Assert.Equal("photo", File.ReadAllText(copy))
-        Assert.False(File.Exists(Path.Combine(pending, "CD1_7_20270430.jpg")))
+        Assert.Equal("photo", File.ReadAllText(Path.Combine(Folder, "run", "shared", "Photo", "Control", "CD1_7_20270430.jpg")))
+        Assert.Equal(0, issuingService.CountPendingPhotoControl)
         Assert.True(issuingService.IsPhotoControlOnline)
     End Sub
 
