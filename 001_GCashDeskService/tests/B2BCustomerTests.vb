@@ -111,13 +111,7 @@ Public Class B2BCustomerTests
 
     <Fact>
     Public Sub AClosedSaleMovesToAnotherCustomerWithItsVoucher()
-        Dim sale = CustomerTransaction("ALPINA", "V-1002")
-        SellAtPreferredPrice(sale, "1;DAY;1")
-        Dim onAccount = Payments.GetMandatoryPaymentOperations(Login, Shift, sale)(0)
-        onAccount.Id = Guid.NewGuid().ToString()
-        Transactions.AddPaymentOperation(Login, Shift, sale, onAccount)
-        Transactions.CloseTransaction(Login, Shift, sale)
-        sale = Transactions.GetTransaction(Login, sale.Id)
+        Dim sale = ClosedOnAccount("V-1002")
 
         Dim current = NewTransaction()
         Assert.True(Customers.GetTransactionPriceCategoryModificationRight(Login, Shift, sale).Value)
@@ -142,16 +136,24 @@ Public Class B2BCustomerTests
 
     <Fact>
     Public Sub AClosedSaleMayMoveToThePublicPriceCategory()
-        Dim sale = CustomerTransaction("ALPINA", "V-3001")
+        Dim sale = ClosedOnAccount("V-3001")
+        NewTransaction()
+        Dim publicCategory = Products.GetPriceCategories(Login, Shift, sale, Nothing).Single(Function(c) c.Id = "1;PUBLIC")
+
+        Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, sale, Customers.GetB2BCustomer(Login, "1;ALPINA"), publicCategory, "V-3001").Value)
+    End Sub
+
+    ''' <summary>
+    ''' A sale of a day pass to ALPINA with its voucher, closed on account, read back.
+    ''' </summary>
+    Private Function ClosedOnAccount(ByVal voucher As String) As TransactionView
+        Dim sale = CustomerTransaction("ALPINA", voucher)
         SellAtPreferredPrice(sale, "1;DAY;1")
         Dim onAccount = Payments.GetMandatoryPaymentOperations(Login, Shift, sale)(0)
         onAccount.Id = Guid.NewGuid().ToString()
         Transactions.AddPaymentOperation(Login, Shift, sale, onAccount)
         Transactions.CloseTransaction(Login, Shift, sale)
-        NewTransaction()
-        Dim publicCategory = Products.GetPriceCategories(Login, Shift, sale, Nothing).Single(Function(c) c.Id = "1;PUBLIC")
-
-        Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, Transactions.GetTransaction(Login, sale.Id), Customers.GetB2BCustomer(Login, "1;ALPINA"), publicCategory, "V-3001").Value)
-    End Sub
+        Return Transactions.GetTransaction(Login, sale.Id)
+    End Function
 
 End Class
