@@ -66,7 +66,7 @@ Public Class StockTests
     End Sub
 
     <Fact>
-    Public Sub NoSaleOfAProductInStockWhileTheStockServerIsDown()
+    Public Sub NoSaleOfAProductInStockWhileTheStockServerIsDownAndStockIsTakenAgainOnceItIsBack()
         Dim transaction = NewTransaction()
         GStock.GGStock.GetServerManager.ServerDown = True
         Dim refused As ValidationView
@@ -74,11 +74,13 @@ Public Class StockTests
             refused = Transactions.AddProductOperation(Login, Shift, transaction, NewLine(KeptInStock))
         Finally
             GStock.GGStock.GetServerManager.ServerDown = False
-            GStock.GGStock.GetServerManager.Reconnect()
         End Try
+        Dim before = Level()
+        Sell(transaction, KeptInStock)
 
         Assert.False(refused.Value)
         Assert.Equal("The link with the stock server is lost.", refused.Message)
+        Assert.Equal(before - 1, Level())
         Pay(transaction, Transactions.GetTransaction(Login, transaction.Id).Amount)
     End Sub
 

@@ -2,7 +2,8 @@
 ' stocks and the articles (single ticket products) they hold, the flows it was sent, the
 ' contingents (capacity a flow date for a product group, price group and B2B customer) and their
 ' capacity flows, and answers the free places from them. The server can go down (a test sets
-' GGStock.GetServerManager.ServerDown): the link is lost at the next call that reaches it.
+' GGStock.GetServerManager.ServerDown): the link is lost at the next call that reaches it, and the
+' library takes it again itself once the server is up.
 Imports GBasic
 
 Namespace GStock
@@ -131,12 +132,14 @@ Namespace GStock
 
         ''' <summary>
         ''' The state of the server itself. A test sets it to take the server down; IsConnected
-        ''' turns False at the next call that reaches the server (a flow, a free count ...).
+        ''' turns False at the next call that reaches the server (a flow, a free count ...), and True
+        ''' again at the first status read or call once the server is up.
         ''' </summary>
         Public Property ServerDown As Boolean
 
         Public ReadOnly Property IsConnected As Boolean Implements GBasic.IServerManager.IsConnected
             Get
+                If Not _connected Then _connected = Not ServerDown
                 Return _connected
             End Get
         End Property
@@ -148,7 +151,6 @@ Namespace GStock
         End Property
 
         Public Function Reconnect() As Boolean Implements GBasic.IServerManager.Reconnect
-            _connected = Not ServerDown
             Return CheckLink("GStockServerManager", "Reconnect")
         End Function
 
@@ -158,7 +160,7 @@ Namespace GStock
         End Function
 
         Friend Function CheckLink(ByVal className As String, ByVal methodName As String) As Boolean
-            If ServerDown Then _connected = False
+            _connected = Not ServerDown
             If _connected Then Return True
             Dim gb = New GBGlobal().GB
             gb.Error.InitWithString("Stock server not connected", GBasic.GDeclaration.EErrorLevel.error, className, methodName, "")
