@@ -273,11 +273,11 @@ namespace GWSDTAService {
           Directory.CreateDirectory(path);
         }
 
-        StreamWriter w = File.AppendText(Path.Combine(path, fileName));
-        w.WriteLine(msg);
-        w.Flush();
-        w.Close();
-        w.Dispose();
+        using (StreamWriter w = File.AppendText(Path.Combine(path, fileName))) {
+          w.WriteLine(msg);
+          w.Flush();
+          w.Close();
+        }
       }
       catch {}
     }
@@ -431,11 +431,11 @@ namespace GWSDTAService {
           MakeArchi(now.Date);
 
           bool exists = File.Exists(_filePath);
-          StreamWriter w = File.AppendText(_filePath);
-
-          w.WriteLine(msg);
-          w.Flush();
-          w.Close();
+          using (StreamWriter w = File.AppendText(_filePath)) {
+            w.WriteLine(msg);
+            w.Flush();
+            w.Close();
+          }
 
           if (!exists) {
             // The creation time is set by hand. Archiving relies on it to detect a new day.
