@@ -253,7 +253,8 @@ Partial Public Class GDataCarrierService
         boolresult = True
 
         ' The upper bound is evaluated once, before the first pass, while boolresult is still
-        ' True, so the loop runs over indexes 1 to Count and reads the collection as 1-based. An
+        ' True, so the loop runs over indexes 1 to Count, stopping at the first failed AddNew, and
+        ' reads the collection as 1-based. An
         ' empty list skips the loop and returns True.
         For i = 1 To (Request.RRecycledKeycards.Count) And boolresult
             ' The same mRecykeyCard instance serves every serial. Each field is set again on every
@@ -264,6 +265,7 @@ Partial Public Class GDataCarrierService
             mRecykeyCard.RecycledDate.Value = Now
             boolresult = mRecykeyCard.AddNew
             mRecykeyCard.Raz()
+            If Not boolresult Then Exit For
         Next
         AddNewUpdateRKeycard = boolresult
     End Function
@@ -283,7 +285,7 @@ Partial Public Class GDataCarrierService
                 ' object left from the previous serial.
                 mBadgeHisto = New GGCLient.GBadgeHisto
                 If MyGClient.FindBadgeHistoFromSerialNumber(companyId, New GBasic.GBString(serial), False, mBadgeHisto) Then
-                    boolresult = mBadgeHisto.Recycle(True)
+                    boolresult = mBadgeHisto.Recycle(True) AndAlso boolresult
                 End If
             Next
         End If
