@@ -69,8 +69,8 @@ Namespace AccessControl
       _dataCarrierFeaturesDataSet = New DataCarrierDataSet
       _dataCarrierFeaturesReport = New DataCarrierFeaturesReport
 
-      ' The data source is bound while the data set is still empty. The owner and permission rows
-      ' below go into this same bound instance.
+      ' The data source is bound while the data set is still empty. It is bound again once the
+      ' owner and permission rows below have been added.
       _dataCarrierFeaturesReport.SetDataSource(_dataCarrierFeaturesDataSet)
 
       Dim companyId As String = String.Empty
@@ -262,6 +262,8 @@ Namespace AccessControl
           _dataCarrierFeaturesDataSet.Permission.AddPermissionRow(newPermissionRow)
         Next
       End If
+
+      _dataCarrierFeaturesReport.SetDataSource(_dataCarrierFeaturesDataSet)
 
       Return _dataCarrierFeaturesReport
 
