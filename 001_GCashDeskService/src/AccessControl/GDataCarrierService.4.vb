@@ -381,6 +381,7 @@ Namespace AccessControl
                     ' Reloading requires both the reload group ticket's company code and code to
                     ' be non-empty.
                     If sdPermissionView.IsReloadable() AndAlso
+                        gticket IsNot Nothing AndAlso
                         gticket.ReloadGroupTicket_CompanyCode.Value.Length > 0 AndAlso
                         gticket.ReloadGroupTicket_Code.Value.Length > 0 Then
 
@@ -392,6 +393,7 @@ Namespace AccessControl
 
                     If GetRight(login, RightEnum.Refund) AndAlso
                         sdPermissionView.IsRefundable AndAlso
+                        gticket IsNot Nothing AndAlso
                         gticket.RefundTicket_CompanyCode.Value.Length > 0 AndAlso
                         gticket.RefundTicket_Code.Value.Length > 0 Then
 
@@ -407,6 +409,7 @@ Namespace AccessControl
                     If GetRight(login, RightEnum.Paylater) AndAlso
                         sdPermissionView.RemainingCredit < 0 AndAlso
                         sdPermissionView.IsPaylaterAble AndAlso
+                        gticket IsNot Nothing AndAlso
                         gticket.PaylaterContractOver_Type <> GData.GDeclaration.ETicketPaylaterContractType.eCTNone AndAlso
                         Not String.IsNullOrEmpty(gticket.PaylaterContractOver_CompanyCode.Value) AndAlso
                         Not String.IsNullOrEmpty(gticket.PaylaterContractOver_Code.Value) Then
@@ -444,15 +447,15 @@ Namespace AccessControl
         End Function
 
         ''' <summary>
-        ''' The miles check applies only to companies that allow "SEPLoyaltyMilesCard", and company
-        ''' must not be Nothing. Without a matching sale operation it passes and leaves
+        ''' The miles check applies only to companies that allow "SEPLoyaltyMilesCard". Without a
+        ''' company it passes. Without a matching sale operation it passes and leaves
         ''' _readLoyaltyCard unchanged. On success it stores the card read. On failure it clears the
         ''' card and refuses.
         ''' </summary>
         Private Function ValidateMilesCancelation(login As LoginView, shift As ShiftView, transaction As TransactionView, permission As GSDControl.PermissionView, company As GCompany) As Boolean
             Dim siLoyaltyReadCard As String = String.Empty
 
-            If company.Allow("SEPLoyaltyMilesCard") Then
+            If company IsNot Nothing AndAlso company.Allow("SEPLoyaltyMilesCard") Then
                 Dim sOperation As GSOperation = HelperModule.GetSoperationWithPermissionId(login, permission.Id)
                 If sOperation Is Nothing Then
                     Return True
