@@ -55,8 +55,8 @@ Partial Public Class GDataCarrierService
         ' A price group that belongs to a group only allows the refund ticket if that group links
         ' it at its minimum unit. Otherwise no refund product is set, and the unit price lookup
         ' later finds nothing.
-        If (_lastFoundPriceGroup.Group_CompanyCode.Value.Length <> 0 OrElse _lastFoundPriceGroup.Group_Code.Value.Length <> 0) AndAlso Not _
-           _lastFoundPriceGroup.IsLinkTicketGroup(gDefaultTicket.RefundTicket_Code, gDefaultTicket.RefundTicket_MinUnit.Value) Then
+        If _lastFoundPriceGroup Is Nothing OrElse gDefaultTicket Is Nothing OrElse ((_lastFoundPriceGroup.Group_CompanyCode.Value.Length <> 0 OrElse _lastFoundPriceGroup.Group_Code.Value.Length <> 0) AndAlso Not _
+           _lastFoundPriceGroup.IsLinkTicketGroup(gDefaultTicket.RefundTicket_Code, gDefaultTicket.RefundTicket_MinUnit.Value)) Then
             _lastFoundProduct = Nothing
             ' A unit of 1 keeps later price lookups at a neutral value when there is no product.
             _lastFoundValidityUnit = 1
@@ -68,11 +68,19 @@ Partial Public Class GDataCarrierService
             ' The refund product is always taken at its minimum unit, and the validity unit
             ' follows it.
             _lastFoundProduct = HelperModule.GetGTicket(gPriceGroup, GBasic.GGBasic.FormatId(gDefaultTicket.RefundTicket_CompanyCode, gDefaultTicket.RefundTicket_Code, gDefaultTicket.RefundTicket_MinUnit.Value))
-            _lastFoundValidityUnit = _lastFoundProduct.MinUnit
+            If _lastFoundProduct Is Nothing Then
+                _lastFoundValidityUnit = 1
 
-            Dim productItem As New ListItemView(GGBasic.FormatId(_lastFoundProduct.CompanyCode, _lastFoundProduct.Code, _lastFoundProduct.MinUnit), GGlobal.MyGData.GetLabel(_lastFoundProduct, _lastFoundProduct.MinUnit))
-            type.List = New ListItemView() {productItem}
-            type.DefaultValue = productItem
+                Dim noneItem As New ListItemView(_cNoneId, String.Empty)
+                type.List = New ListItemView() {noneItem}
+                type.DefaultValue = noneItem
+            Else
+                _lastFoundValidityUnit = _lastFoundProduct.MinUnit
+
+                Dim productItem As New ListItemView(GGBasic.FormatId(_lastFoundProduct.CompanyCode, _lastFoundProduct.Code, _lastFoundProduct.MinUnit), GGlobal.MyGData.GetLabel(_lastFoundProduct, _lastFoundProduct.MinUnit))
+                type.List = New ListItemView() {productItem}
+                type.DefaultValue = productItem
+            End If
         End If
 
         Return type
