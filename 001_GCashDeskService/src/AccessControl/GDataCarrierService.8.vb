@@ -63,7 +63,7 @@ Namespace AccessControl
                                     Dim lSingleLinkedLCollectionGSOperation As New GCollectionGSOperation
                                     Dim lSingleLinkedLDicoOperator As New Dictionary(Of GSOperation, Integer)
                                     If Not GGlobal.MyGSale.FindSOperationsFromMoreInfo(lMoreInfo, New GBasic.GBString(lPermissionId), lSingleLinkedLCollectionGSOperation, lSingleLinkedLDicoOperator) OrElse
-                                            lGCollectionGSOperation.Count <> 1 Then
+                                            lSingleLinkedLCollectionGSOperation.Count <> 1 Then
                                         ' A failed lookup for any linked permission abandons the
                                         ' whole group and returns Nothing, instead of returning a
                                         ' partial set of cancellation lines.
@@ -95,6 +95,8 @@ Namespace AccessControl
                             Next
                         End If
 
+                        DataCarrierFeature.GB2BCustomerService.MyInstance.B2BCustomerFromDataCarrier = Nothing
+                        DataCarrierFeature.GTransactionAdditionalDataService.MyInstance.VoucherFromDataCarrier = Nothing
                         For Each lAttribute As AttributeView In attributes
                             Select Case lAttribute.AttributeTypeId
                                 Case _cB2BCustomerId
