@@ -450,11 +450,12 @@ Namespace AccessControl
             End If
 
             ' When the printer does not start within the wait, the queued request is deleted and
-            ' printing is unpaused. The method then returns a positive validation with no message.
+            ' printing is unpaused. The method then returns a failed validation with the
+            ' recycling error.
             If Not request.WaitUntilBeginningTreatingRequest(10) Then
                 request.DeleteWait()
                 GGlobal.MyGDevice.StopPausePrint(request.LocalPrinterCode)
-                Return New ValidationView(True)
+                Return New ValidationView(False, FindMessage(LocalizationEnum.RecyclingError))
             End If
 
             ' Polls every 250 ms until the status leaves Waiting, InProcess, Printing and
