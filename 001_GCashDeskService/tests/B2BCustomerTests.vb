@@ -141,6 +141,8 @@ Public Class B2BCustomerTests
         Dim publicCategory = Products.GetPriceCategories(Login, Shift, sale, Nothing).Single(Function(c) c.Id = "1;PUBLIC")
 
         Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, sale, Customers.GetB2BCustomer(Login, "1;ALPINA"), publicCategory, "V-3001").Value)
+        ' Without a customer the sale stays with its own.
+        Assert.True(Customers.ValidateTransactionB2BCustomerModification(Login, Shift, sale, Nothing, publicCategory, "V-3001").Value)
     End Sub
 
     ''' <summary>

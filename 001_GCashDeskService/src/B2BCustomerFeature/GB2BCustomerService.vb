@@ -419,6 +419,8 @@ Public Class GB2BCustomerService
             If (toB2bCustomer Is Nothing) Then
                 Return New ValidationView(False, GetExceptionString)
             End If
+        Else
+            toB2bCustomer = fromB2bCustomer
         End If
 
         Dim toPriceGroup As GData.GPriceGroup = Nothing
@@ -547,6 +549,11 @@ Public Class GB2BCustomerService
         Dim toB2bCustomer As GData.GContractCustomer = Nothing
         If (b2bCustomer IsNot Nothing) Then
             toB2bCustomer = GetGContractCustomer(b2bCustomer.Id)
+            If (toB2bCustomer Is Nothing) Then
+                Return Nothing
+            End If
+        Else
+            toB2bCustomer = GetGContractCustomer(transaction.B2BCustomerId)
             If (toB2bCustomer Is Nothing) Then
                 Return Nothing
             End If
@@ -739,6 +746,9 @@ Public Class GB2BCustomerService
                         Dim temp1 As Skidata.Services.AttributeView = paymentAttribute
                         temp1.Id = Guid.NewGuid.ToString
                         statusModification = GPaymentAdditionalDataService.MyInstance.AddPaymentAttribute(login, shift, resAllSOperation, paymentView, paymentAttribute)
+                        If statusModification Is Nothing OrElse statusModification.Value = False Then
+                            Exit For
+                        End If
                     Next
                 End If
             End If
