@@ -136,6 +136,7 @@ Namespace B2BCustomerFeature
       ' The voucher is cleared only when the last operation is a voucher operation. Otherwise
       ' nothing changes, and the result is still valid.
       If (GGlobal.MyGSale.FindLastOperation(gSOperation)) AndAlso
+         (gSOperation.TransactionCode.ToString() = transaction.Id) AndAlso
          (gSOperation.OperationType = GSale.GDeclaration.EOperation.eotaa_Voucher) Then
         gSOperation.Voucher = New GBasic.GBString("")
         gSOperation.Update(Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)
