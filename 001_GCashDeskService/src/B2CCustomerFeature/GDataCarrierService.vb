@@ -308,7 +308,7 @@ Public Class GDataCarrierService
                     If gCompany Is Nothing OrElse Not MyGClient.FindClientFromSerialNumber(gCompany.Code, New GBString(readPermissionData.SerialNumberAndChipId), clientNumber, True) Then Return result
                 End If
                 Return New ValidationView(True)
-            Case _cLoyaltyUnselectingId
+            Case _cLoyaltyUnselectingId, _cLoyaltyContractId
                 Dim gBadgeHisto As GGCLient.GBadgeHisto = Nothing
                 If Not String.IsNullOrEmpty(transaction.DataCarrierId) AndAlso transaction.DataCarrierId = dataCarrier.Id Then
                     gBadgeHisto = GetGBadgeHistoFromSerialNumber(gCompany.Code, New GBString(transaction.DataCarrierId))
