@@ -159,6 +159,8 @@ Namespace B2CCustomerFeature
                                                         String.Concat(CType(lAttributeType, PictureAttributeTypeView).PicturePath, "\", lNewPhotoFileName), True)
                                     lMiString = lNewPhotoFileName
                                 Catch ex As Exception
+                                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                                    lMiString = Nothing
                                 End Try
                             Else
                                 lMiString = Nothing
