@@ -134,10 +134,10 @@ Namespace B2CCustomerFeature
         ''' If there is a B2CCustomer from Sale Attribute, the b2c customer is updated in product-operation.
         ''' </remarks>
         Public Overrides Function AddProductOperation(ByVal login As LoginView, ByVal shift As ShiftView, ByVal transaction As TransactionView, ByVal productOperation As ProductOperationView) As ValidationView
-            ' With no operation, in modification mode, or with no customer chosen, no result is
-            ' returned and the base implementation is not called.
+            ' With no operation, in modification mode, or with no customer chosen, the base
+            ' implementation handles the call.
             If (productOperation Is Nothing OrElse HelperModule.IsProductAttributesModification(productOperation) OrElse GProductAdditionalDataService.MyInstance.B2CCustomerFromSaleAttribute Is Nothing) Then
-                Return Nothing
+                Return MyBase.AddProductOperation(login, shift, transaction, productOperation)
             End If
 
             ' The operation is reloaded from the database; if it is not found, the base
