@@ -238,9 +238,9 @@ Namespace DataCarrierFeature
                     ' A non-null but empty consumer list rejects every consumer category.
                     If Not ConsumerCategories Is Nothing Then
                         If consumerCategory Is Nothing Then
-                            Return New ValidationView(False, FindMessage(LocalizationEnum.NullPriceCategory))
+                            Return New ValidationView(False, FindMessage(LocalizationEnum.NullConsumerCategory))
                         ElseIf Not _consumerCategoriesDictionary.ContainsKey(consumerCategory.Id) Then
-                            Return New ValidationView(False, FindMessage(LocalizationEnum.WrongPriceCategory) + " " + consumerCategory.StringRepresentation + ".")
+                            Return New ValidationView(False, FindMessage(LocalizationEnum.WrongConsumerCategory) + " " + consumerCategory.StringRepresentation + ".")
                         End If
                         Return New ValidationView(True)
                     End If
