@@ -158,9 +158,13 @@ Public Class GActionPadService
                   myGActions.Add(GInventoryService.GAction.GetGAction(key, userTagTable(key)))
               End If
           Next key
-          ' The pad width grows with the number of actions, not with the priority values. For
-          ' example, 25 actions give "000", so priority 7 becomes key prefix "007".
-          Dim myIndexFormat As String = New String("0"c, myGActions.Count \ 10 + 1)
+          ' The pad width follows the widest priority value. For example, a largest priority
+          ' of 25 gives "00", so priority 7 becomes key prefix "07".
+          Dim myPriorityLength As Integer = 1
+          For Each myPriorityGAction As GInventoryService.GAction In myGActions
+              myPriorityLength = Math.Max(myPriorityLength, myPriorityGAction.Priority.ToString.Length)
+          Next myPriorityGAction
+          Dim myIndexFormat As String = New String("0"c, myPriorityLength)
           Dim myActionInfoViews As New Generic.SortedList(Of String, ActionInfoView)(myGActions.Count)
           For Each myGAction As GInventoryService.GAction In myGActions
               Dim myActionInfoView As New ActionInfoView
