@@ -113,7 +113,7 @@ Public Class GEMailService
             ' The loop starts at 1 because entry 0 is already the constructor recipient.
             If CCsBCCsArray IsNot Nothing AndAlso CCsBCCsArray.Length > 0 Then
                 For i As Integer = 1 To CCsBCCsArray.Length - 1
-                    mail.To.Add(CCsBCCsArray(i))
+                    If Not String.IsNullOrWhiteSpace(CCsBCCsArray(i)) Then mail.To.Add(CCsBCCsArray(i))
                 Next i
             End If
             If Not String.IsNullOrEmpty(eMail.AddressCC) Then
@@ -121,10 +121,10 @@ Public Class GEMailService
                     ' The split array is reused here; its To entries have already been added.
                     CCsBCCsArray = eMail.AddressCC.Split(";"c)
 
-                    ' Entries are not trimmed. An empty entry, such as one after a trailing ';',
-                    ' makes MailAddressCollection.Add throw before the Try around Send.
+                    ' Entries are not trimmed. Empty entries, such as one after a trailing ';',
+                    ' are skipped.
                     For Each [single] As String In CCsBCCsArray
-                        mail.CC.Add([single])
+                        If Not String.IsNullOrWhiteSpace([single]) Then mail.CC.Add([single])
                     Next
 
                 Else
@@ -137,7 +137,7 @@ Public Class GEMailService
                     CCsBCCsArray = eMail.AddressBCC.Split(";"c)
 
                     For Each [single] As String In CCsBCCsArray
-                        mail.Bcc.Add([single])
+                        If Not String.IsNullOrWhiteSpace([single]) Then mail.Bcc.Add([single])
                     Next
 
                 Else
@@ -179,7 +179,10 @@ Public Class GEMailService
             Catch ex As Exception
                 ' Send failures are returned as a failed validation holding the full exception
                 ' text.
+                mail.Dispose()
                 Return New ValidationView(False, ex.ToString)
+            Finally
+                smtp.Dispose()
             End Try
             If Not att Is Nothing Then
                 att.Dispose()

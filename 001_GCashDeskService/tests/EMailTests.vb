@@ -30,6 +30,12 @@ Public Class EMailTests
         Assert.Contains("X-Envelope-From: tickets@valley.example", message)
         Assert.Contains("X-Envelope-To: anna@example.org, bob@example.org, desk@valley.example", message)
         Assert.Contains("Two day passes.", message)
+
+        ' A list that ends with its separator names no more recipients.
+        sent = Mail.SendEMail(configuration, New EMailView With {.AddressFrom = configuration.ShipperAddress, .AddressTo = "anna@example.org;",
+                              .AddressCC = "desk@valley.example;", .Subject = subject & " again", .Body = "Two day passes.", .Attachments = New String() {}})
+        Assert.True(sent.Value, sent.Message)
+        Assert.Contains("X-Envelope-To: anna@example.org, desk@valley.example", Assert.Single(SmtpReceiver.Messages().Skip(received), Function(m) m.Contains(subject & " again")))
     End Sub
 
     <Fact>
