@@ -139,7 +139,7 @@ Public Class GGCashDeskService
 
     'INIT BASE LAYER
     If Not GGlobal.MyGSafe.Init() Then Return New Skidata.Services.ValidationView(False, GetExceptionString())
-    Splasher.MyInstance.ReportProgress(70, FindMessage(LocalizationEnum.InitCashDesk))
+    Splasher.MyInstance.ReportProgress(10, FindMessage(LocalizationEnum.InitCashDesk))
     If Not GGlobal.MyGDevice.Init() Then Return New Skidata.Services.ValidationView(False, GetExceptionString())
     Splasher.MyInstance.ReportProgress(20, FindMessage(LocalizationEnum.InitCashDesk))
     If Not GGlobal.MyGData.Init() Then Return New Skidata.Services.ValidationView(False, GetExceptionString())
@@ -379,6 +379,7 @@ Public Class GGCashDeskService
   Private _TM_GD As GTransmission.GTransmissionModel
   Public Function CheckReceiveGD(ByVal login As LoginView) As Boolean
     Dim cashDesk As GData.GCashDesk = MyInstance.CashDesk
+    If cashDesk Is Nothing Then Return False
     ' Inventory data is received only by a desk of type cdtCashDesk.
     If Not cashDesk.TypeCodeIs(GData.GDeclaration.ECashDeskType.cdtCashDesk) Then
       GGlobal.TraceMsg(GBasicCS.TraceLevel.WARN, "CheckReceiveGD: cash desk type is not CashDesk")
@@ -453,7 +454,7 @@ Public Class GGCashDeskService
     ' Failure is traced with the detailed exception text and returned with the plain one.
     If Not _TM_GD.ReceiveLocal(Nothing, False) Then
       GGlobal.TraceMsg(GBasicCS.TraceLevel.ERR,
-                      "ReceiveGD Error", GetExceptionString(True))
+                      "ReceiveGD Error {0}", GetExceptionString(True))
       Return New Skidata.Services.ValidationView(False, GetExceptionString())
     End If
 
