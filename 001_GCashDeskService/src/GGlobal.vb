@@ -235,11 +235,12 @@ Module GGlobal
             fullPath = Path.Combine(fullPathtemp, photoName)
             Try
                 Directory.CreateDirectory(fullPathtemp)
-                ' With no overwrite, an existing local file makes the copy throw. The empty Catch
-                ' swallows that and any other error, so the caller is never told whether the photo
+                ' With no overwrite, an existing local file makes the copy throw. The Catch
+                ' traces that and any other error, but the caller is never told whether the photo
                 ' was saved.
                 File.Copy(tempPhoto, fullPath, False)
-            Catch
+            Catch ex As Exception
+                TraceException(ex, "SavePhotoShared: " + fullPath)
             End Try
 
         End If
