@@ -175,6 +175,7 @@ Public Class GIssuingService
 
             If CopyControlPhoto(fileName) = True Then
                 _photoControlOnline = True
+                _timerPhotoControl.Interval = 2000
             Else
                 _photoControlOnline = False
                 SyncLock _queuePhotoControl
@@ -1217,7 +1218,7 @@ Public Class GIssuingService
             msg = msg + vbNewLine
         End If
 
-        msg = msg + gprinter.PrinterName + ","
+        If gprinter IsNot Nothing Then msg = msg + gprinter.PrinterName + ","
         If gsupport IsNot Nothing Then 'theoriquement il y aura toujours un GSupport : since mobilé!!!
             msg = msg + " " + MyGData.GetLabel(gsupport)
         End If
@@ -1438,7 +1439,7 @@ Public Class GIssuingService
         DRequest.CompanyCode.Value = MyGSale.SCashState.CompanyCode.Value
         DRequest.CashDeskCode.Value = MyGSale.SCashState.CashDeskCode.Value
         DRequest.PaperSource = pps.PaperSource
-        DRequest.Support = New GCodeAndCompany(gcompany.ReceiptSupport_Code.Value, MyGSale.SCashState.CompanyCode.Value)
+        DRequest.Support = New GCodeAndCompany(gcompany.ReceiptSupport_Code.Value, gcompany.ReceiptSupport_CompanyCode.Value)
         DRequest.LocalPrinterCode = pps.Printer.LocalPrinterCode
         DRequest.DistantPrinterCode = pps.Printer.DistantPrinterCode
         DRequest.Quantity = 1
@@ -1691,13 +1692,6 @@ Public Class GIssuingService
             SetPrintedLinkTicketNumber(SOpe)
         End If
 
-        ' NumberOfPrinted 0 is saved before any request exists, so a later StartTicketsIssuing
-        ' resumes instead of building the requests again. NumberOfDuplicate stays -2 until a
-        ' duplicate printer is prepared below.
-        SOpe.NumberOfPrinted = 0
-        SOpe.NumberOfDuplicate = -2
-        SOpe.Update(False)
-
         If PFType = GData.GDeclaration.EPFType.SALE Then
             DRequest.RequestType = ERequestType.PRINTING
         Else
@@ -1732,6 +1726,13 @@ Public Class GIssuingService
 
         Dim gpriceGroup As GPriceGroup = HelperModule.GetGPriceGroup(GGBasic.FormatId(SOpe.TicketCompanyCode, SOpe.PriceGroupCode))
         If gpriceGroup Is Nothing Then Return False
+
+        ' NumberOfPrinted 0 is saved before any request exists, so a later StartTicketsIssuing
+        ' resumes instead of building the requests again. NumberOfDuplicate stays -2 until a
+        ' duplicate printer is prepared below.
+        SOpe.NumberOfPrinted = 0
+        SOpe.NumberOfDuplicate = -2
+        SOpe.Update(False)
 
         ' Refreshes the pause state before requests are queued.
         CheckFiscalDeviceState()
@@ -2660,6 +2661,7 @@ Public Class GIssuingService
         End If
         ' With no matching period the dates stay unchanged and the method returns False.
         If rs.EOF Then
+            rs.Close()
             Return False
         End If
 
@@ -2870,7 +2872,7 @@ Public Class GIssuingService
                             LinkQuantity = 1
                         End If
                         ' The serial number goes on up to LinkQuantity consecutive orders. The
-                        ' loop stops once Num passes LinkQuantity.
+                        ' loop stops once Num passes the last order this ticket covers.
                         For i = 0 To LinkQuantity - 1
                             If sope.FindSSaleMoreInfo(code, Num, SSaleMoreInfo) Then
                                 SSaleMoreInfo.Info.Value = Request.SerialNumber.Value
@@ -2887,7 +2889,7 @@ Public Class GIssuingService
 
                             Num.Value += 1
 
-                            If Num.Value > sope.LinkQuantity Then
+                            If Num.Value > sope.LinkQuantity * If(sope.MainInternalRef > 0 AndAlso NumOrder > 1 AndAlso sope.NumberOfPrinted = -2, NumOrder, 1) Then
                                 Exit For
                             End If
                         Next
