@@ -120,8 +120,8 @@ Module GLastReadPermissionData
                 badgeHisto = Nothing
             End If
             If badgeHisto Is Nothing Then
-                badgeHisto = New GGCLient.GBadgeHisto
                 If GGlobal.MyGClient.CConfig.NVCClientSelection.Value Then
+                    badgeHisto = New GGCLient.GBadgeHisto
                     If Not GGlobal.MyGClient.FindBadgeHistoFromSerialNumber(New GBasic.GBString(login.CompanyId), New GBasic.GBString(_lastReadPermissionData.SerialNumberAndChipId), False, badgeHisto) Then
                         badgeHisto = Nothing
                     End If
