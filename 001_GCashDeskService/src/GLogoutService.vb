@@ -39,6 +39,7 @@ Public Class GLogoutService
 
         If transaction Is Nothing Then
             result = New ValidationView(False, GGlobal.MyGMessage.FindMessage(_cLocalizationDomain, _cArgumentNull))
+            Return result
         End If
 
 
