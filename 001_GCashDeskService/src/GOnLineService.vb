@@ -207,14 +207,13 @@ Public Class GOnLineService
     Public Overrides Function GetServers(login As LoginView) As OnLineServiceShortView()
         'Make server list one time per application session
         Dim needsInit As Boolean = (_servers Is Nothing)
-        ' The list is built from the first caller's login and rights. Later calls, even with
-        ' another login, only refresh the connection status of that same list.
+        ' The list is built from the first caller's login and rights. Every call, even with
+        ' another login, refreshes the connection status of that same list.
         If needsInit Then
             MakeServerList(login)
-        Else
-            'Update connection status
-            UpdateServerList()
         End If
+        'Update connection status
+        UpdateServerList()
         Return _servers.ToArray
 
     End Function
