@@ -219,7 +219,7 @@ Public Class GPaymentAdditionalDataService
                 ' For a photo, the value is a file name in the temporary photo folder. If that
                 ' file exists, it is saved to shared storage before the row is added.
                 Dim filePath As String = String.Concat(GGlobal.GetPathTempPhoto, "\", MySPaymentMoreInfo.Info.Value)
-                If File.Exists(filePath) Then
+                If File.Exists(filePath) AndAlso MySPaymentMoreInfo.Info.Value.IndexOfAny(Path.GetInvalidFileNameChars()) < 0 Then
                     GGlobal.SavePhotoShared(filePath, MySPaymentMoreInfo.Info.Value)
                 End If
             End If
