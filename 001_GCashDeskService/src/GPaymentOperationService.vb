@@ -106,6 +106,7 @@ Public Class GPaymentOperationService
     Friend Sub InitPaymentTypes(ByVal login As LoginView)
         _availablePaymentTypes.Clear()
         _preferredPaymentType = Nothing
+        _cashPaymentType = Nothing
 
         If login Is Nothing Then
             Exit Sub
