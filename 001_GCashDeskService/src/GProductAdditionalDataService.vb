@@ -410,7 +410,7 @@ Public Class GProductAdditionalDataService
 
                     linkedTickets.Add(aLinkTicket)
                     canChangePriceInSOp.Add(aLinkTicket, canChangePriceInSO.Value)
-                    isUnitPriceSetToZero.Add(aLinkTicket, quantityOneTime.Value)
+                    isUnitPriceSetToZero.Add(aLinkTicket, isUnitPriceSetToZeroInSale.Value)
                     quantity.Add(aLinkTicket, quantityInSale)
                     controlledOnPay.Add(aLinkTicket, isControlledOnPay.Value)
 
@@ -709,7 +709,7 @@ Public Class GProductAdditionalDataService
             ' string removes the existing row instead of storing it.
             If saleMoreInfo.Info.Value = String.Empty Then
                 ' Delete SSaleMoreInfo if value is empty
-                operation.DeleteSSaleMoreInfo(saleMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)
+                If Not operation.DeleteSSaleMoreInfo(saleMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled) Then Return New ValidationView(False, HelperModule.GetExceptionString)
             Else
                 ' Update
                 If Not operation.UpdateSSaleMoreInfo(saleMoreInfo, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled) Then Return New ValidationView(False, HelperModule.GetExceptionString)
