@@ -422,7 +422,7 @@ Public Class GReportService
         If actionIconStream IsNot Nothing Then
             Using actionIconStream
                 Using objectIconStream As IO.Stream = SkiData.Resources.ResourceAccessorNew.MyInstance.GetResourceStream(bitmapName2)
-                    newStream = SkiData.Resources.IconGenerator.CombineIcons(actionIconStream, SkiData.Resources.StartSize.Size48x48, ContentAlignment.MiddleCenter, SkiData.Resources.ResourceAccessorNew.MyInstance.GetResourceStream(bitmapName2), SkiData.Resources.StartSize.Size32x32, ContentAlignment.BottomRight)
+                    newStream = SkiData.Resources.IconGenerator.CombineIcons(actionIconStream, SkiData.Resources.StartSize.Size48x48, ContentAlignment.MiddleCenter, objectIconStream, SkiData.Resources.StartSize.Size32x32, ContentAlignment.BottomRight)
                 End Using
             End Using
         End If
@@ -1513,8 +1513,11 @@ Public Class GReportService
                     ' Displays the info value as "label (code)". For example, code "R" with
                     ' label "Red" becomes "Red (R)". This runs only when the attribute is
                     ' backed by an info list; otherwise the raw value is shown.
-                    Dim str As String = moreInfoList(GRepSSale.MoreInfoValue.Value) & " (" & GRepSSale.MoreInfoValue.Value & ")"
-                    GRepSSale.MoreInfoValue.Value = str
+                    Dim infoLabel As String = Nothing
+                    If moreInfoList.TryGetValue(GRepSSale.MoreInfoValue.Value, infoLabel) Then
+                        Dim str As String = infoLabel & " (" & GRepSSale.MoreInfoValue.Value & ")"
+                        GRepSSale.MoreInfoValue.Value = str
+                    End If
                 End If
 
                 _attributeDataSet.SalesReport.Rows.Add(New Object() {GRepSSale.CompanyCode.Value,
@@ -1528,6 +1531,7 @@ Public Class GReportService
                                                               GRepSSale.MoreInfoValue.Value})
                 res.MoveNext()
             Loop
+            res.Close()
         End If
 
         'Fill the PriceCategory table
