@@ -850,9 +850,9 @@ Public Class GTransactionService : Inherits TransactionService
 
 		If Not productOperation.NoValidityEndDate Then
 			' Only the date parts are compared. A start after the end is rejected with
-			' SaleIsNotAllowed.
+			' ValidityEndDateLowerThanValidityStartDate.
 			If Date.Compare(productOperation.ValidityStartDate.Date, productOperation.ValidityEndDate.Date) > 0 Then
-				Return New ValidationView(False, FindMessage(LocalizationEnum.SaleIsNotAllowed))
+				Return New ValidationView(False, FindMessage(LocalizationEnum.ValidityEndDateLowerThanValidityStartDate))
 			End If
 		End If
 
@@ -1336,8 +1336,8 @@ Public Class GTransactionService : Inherits TransactionService
 			If Not (soperations(i).OperationType = GSale.GDeclaration.EOperation.Feedback _
 			 OrElse soperations(i).OperationType = GSale.GDeclaration.EOperation.Info) Then
 
-				results(i) = GetProductOperationViewFrom(login, soperations(i))
-				results(i).SourceId = "CancellationByAutomation"
+				results(realNbLines) = GetProductOperationViewFrom(login, soperations(i))
+				results(realNbLines).SourceId = "CancellationByAutomation"
 				realNbLines += 1
 
 				If flMiles IsNot Nothing Then
