@@ -445,7 +445,7 @@ Partial Friend Module HelperModule
         End If
         ' This four-part id matches the one whose child part GetGSOperationFrom reads to find the
         ' currency.
-        paymentOperation.PaymentTypeId = GGBasic.FormatId(gsOperation.CompanyCode, gsOperation.PaymentTypeCode, gsOperation.CompanyCode, gsOperation.CurrencyCode)
+        paymentOperation.PaymentTypeId = GGBasic.FormatId(gsOperation.TicketCompanyCode, gsOperation.PaymentTypeCode, gsOperation.CompanyCode, gsOperation.CurrencyCode)
         paymentOperation.Amount = gsOperation.CurrencyAmount.Value
 
         ' Rounded to the main currency precision so that values restored from the record match

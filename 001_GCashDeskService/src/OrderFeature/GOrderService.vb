@@ -931,9 +931,11 @@ FALSE_CONDITION:
                 ' payment type instead. Its label stays empty if that type cannot be found.
                 If TmpGContractCustomer Is Nothing OrElse TmpGContractCustomer.TermPaymentForInternet.Value = False Then
                     newOperation.PaymentTypeCode.Value = paymentType.Code.Value
+                    newOperation.TicketCompanyCode.Value = paymentType.CompanyCode.Value
                     newOperation.TicketLabel.Value = MyGData.GetLabel(paymentType)
                 Else
                     newOperation.PaymentTypeCode.Value = MyGData.GDConfig.TermPayment_Code.Value
+                    newOperation.TicketCompanyCode.Value = newOperation.CompanyCode.Value
                     Dim _paymentType As New GData.GPaymentType
                     If MyGData.FindPaymentType(newOperation.CompanyCode, MyGData.GDConfig.TermPayment_Code, _paymentType) Then
                         newOperation.TicketLabel.Value = MyGData.GetLabel(_paymentType)
@@ -1042,6 +1044,7 @@ FALSE_CONDITION:
 
         paymentOperation.TicketLabel.Value = MyGData.GetLabel(ptOrderCredit)
         paymentOperation.PaymentTypeCode.Value = ptOrderCredit.Code.Value
+        paymentOperation.TicketCompanyCode.Value = ptOrderCredit.CompanyCode.Value
 
         'InternalRef
         paymentOperation.InternalRef = sOperation.InternalRef + 1
@@ -1079,6 +1082,7 @@ FALSE_CONDITION:
 
         paymentOperation.TicketLabel.Value = MyGData.GetLabel(ptOrder)
         paymentOperation.PaymentTypeCode.Value = ptOrder.Code.Value
+        paymentOperation.TicketCompanyCode.Value = ptOrder.CompanyCode.Value
 
 
         'InternalRef
