@@ -511,7 +511,7 @@ Partial Friend Module HelperModule
     Friend Function FormatReportFormulas(ByVal formulaText As String) As String
 
         ' Put simple quote around formula text
-        Return "'" & formulaText & "'"
+        Return "'" & Replace(formulaText, "'", "''") & "'"
 
     End Function
     ''' <summary>
