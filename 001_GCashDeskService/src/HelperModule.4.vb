@@ -238,7 +238,7 @@ Partial Module HelperModule
             End If
             message += " - Range: " + numericAttributeType.MinValue.ToString() + " -> " + numericAttributeType.MaxValue.ToString()
         Else
-            message = attributeType.Id + " - Default: " + attributeType.DefaultValue.ToString()
+            message = attributeType.Id + " - Default: " + If(attributeType.DefaultValue Is Nothing, "null", attributeType.DefaultValue.ToString())
         End If
         Return message
     End Function
