@@ -108,10 +108,9 @@ Partial Module HelperModule
         paramDictionary.Add("PCodeAlpha", codeAlpha)
 
         paramDictionary.Add("PCurrencyWithBlank", GGlobal.MyGData.MainCurrency.WithBlank.Value)
-        ' login is dereferenced here, so this line needs a login even though the checks above
-        ' allow Nothing. PUseAccountingDate is True only in shift operation and reconciliation
-        ' modes.
-        paramDictionary.Add("PUseAccountingDate", login.LoginMode = LoginModeEnum.shiftOperation OrElse login.LoginMode = LoginModeEnum.reconciliation)
+        ' Without a login PUseAccountingDate is False. PUseAccountingDate is True only in shift
+        ' operation and reconciliation modes.
+        paramDictionary.Add("PUseAccountingDate", login IsNot Nothing AndAlso (login.LoginMode = LoginModeEnum.shiftOperation OrElse login.LoginMode = LoginModeEnum.reconciliation))
         paramDictionary.Add("PPageTranslation", FindMessage(LocalizationEnum.PageTranslation))
         paramDictionary.Add("POfTranslation", FindMessage(LocalizationEnum.OfTranslation))
         ' PDateTimeNull is the value the data layer uses for a null date, so report formulas can
