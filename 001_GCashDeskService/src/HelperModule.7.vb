@@ -234,7 +234,9 @@ Partial Friend Module HelperModule
                             ' ListItemView whose Id holds both the company code and the code. The
                             ' type test is an exact match.
                             Case Else
-                                If _cAttributeItem.Value.GetType Is GetType(B2CCustomerView) Then
+                                If _cAttributeItem.Value Is Nothing Then
+                                    ' No value: the addressee fields are left as they are.
+                                ElseIf _cAttributeItem.Value.GetType Is GetType(B2CCustomerView) Then
                                     Dim RB2CCustomer = CType(_cAttributeItem.Value, B2CCustomerView)
                                     _cAddresseeData.Name = CType(RB2CCustomer, B2CCustomerView).StringRepresentation
                                     _cAddresseeData.Address1 = RB2CCustomer.Address1
