@@ -587,8 +587,9 @@ Partial Module HelperModule
             Return Nothing
         End If
 
-        Dim logoBitmap As New Bitmap(logoPath)
-        Return GGlobal.MyGBasic.ImageToBytes(logoBitmap)
+        Using logoBitmap As New Bitmap(logoPath)
+            Return GGlobal.MyGBasic.ImageToBytes(logoBitmap)
+        End Using
     End Function
 
     ''' <summary>
