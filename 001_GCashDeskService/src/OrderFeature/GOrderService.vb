@@ -353,9 +353,9 @@ FALSE_CONDITION:
             beginCommitDone = csBeginPersistenceResult Is Nothing OrElse csBeginPersistenceResult.Value
         End If
         Dim beginCommitWasCalled As Boolean = MyGClient.BeginTransaction
-        Dim copyResult As ValidationView = Nothing
+        Dim copyResult As ValidationView = New ValidationView(False, GetExceptionString)
         ' The copy runs only when both persistence and the client transaction began; otherwise
-        ' copyResult stays Nothing.
+        ' copyResult stays a failed result.
         If beginCommitDone Then
             If beginCommitWasCalled = True Then
                 copyResult = CopyOrderPaymentToSale(login, shift, transaction, orderPayment.Id, nOrderPaymentView.B2CCustomerId, _GPaymentOrder)
@@ -910,7 +910,7 @@ FALSE_CONDITION:
             End If
 
             Dim CurrencyAmount As Double
-            If ris Then ris = currency.Convert(AmountSale, MyGData.MainCurrency, CurrencyAmount)
+            If ris Then ris = MyGData.MainCurrency.Convert(AmountSale, currency, CurrencyAmount)
             If ris Then
                 ' The company code of the payment line comes from the last sale line built in the
                 ' loop.
