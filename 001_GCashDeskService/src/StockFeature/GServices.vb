@@ -243,7 +243,7 @@ Namespace StockFeature
                             If Not StockHelper.MICals Is Nothing AndAlso StockHelper.MICals.Count > 0 Then
                                 Dim listMI As New List(Of GSale.GSSaleMoreInfo)
                                 Dim hasMiBeenFound As Boolean = False
-                                If aSOperation.FindAllSSaleMoreInfos(listMI, False, Nothing, 0) AndAlso Not listMI Is Nothing AndAlso listMI.Count > 0 Then
+                                If Operation.FindAllSSaleMoreInfos(listMI, False, Nothing, 0) AndAlso Not listMI Is Nothing AndAlso listMI.Count > 0 Then
                                     Dim miCal As String = String.Empty
                                     For Each MI In listMI
                                         If StockHelper.MICals.TryGetValue(MI.Code.Value, miCal) Then
@@ -521,6 +521,7 @@ Namespace StockFeature
                                 ' point. The code part of the item id names the chosen period
                                 ' type.
                                 Dim myValue As Services.ListItemView = attribute.Value
+                                Dim pendingFlows As New List(Of KeyValuePair(Of GStock.GContingent, Date))
                                 For Each myContingent As GStock.GContingent In StockHelper.ContingentList
                                     If myContingent.CalendarCode.Value = CalCode AndAlso myContingent.PeriodTypeCode.Value = GGBasic.GetCodeFromId(myValue.Id).Value Then
                                         Dim aPeriodType As New GData.GPeriodType
@@ -538,18 +539,21 @@ Namespace StockFeature
                                             ' negative qte, so it passes unless the free room is
                                             ' below that negative value.
                                             If qte <= myContingent.GetFree(aPeriod.StartDate.Value) Then
-                                                Dim gcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.UserCode.Value, login.CompanyId)
-                                                Dim CDcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskCode.Value, login.CompanyId)
-                                                Dim CDModelcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskModelCode.Value, login.CompanyId)
-                                                myContingent.AddFlow(aPeriod.StartDate.Value, qte, gcode, CDcode, CDModelcode, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)
+                                                pendingFlows.Add(New KeyValuePair(Of GStock.GContingent, Date)(myContingent, aPeriod.StartDate.Value))
                                             Else
-                                                ' Flows already added for earlier matching
-                                                ' contingents in this loop are not undone here
-                                                ' before returning the refusal.
+                                                ' No flow is booked until every matching
+                                                ' contingent has been checked for room.
                                                 Return New Services.ValidationView(False, FindMessage(LocalizationEnum.ContingentOverun) & " (" & myContingent.Label.Value & ")")
                                             End If
                                         End If
                                     End If
+                                Next
+                                For Each pending As KeyValuePair(Of GStock.GContingent, Date) In pendingFlows
+                                    Dim qte As Integer = CShort(IIf(GGlobal.MyGSale.IsCancelOperation(aSOperation.OperationType), -1, 1)) * productOperation.Quantity
+                                    Dim gcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.UserCode.Value, login.CompanyId)
+                                    Dim CDcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskCode.Value, login.CompanyId)
+                                    Dim CDModelcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskModelCode.Value, login.CompanyId)
+                                    pending.Key.AddFlow(pending.Value, qte, gcode, CDcode, CDModelcode, Not GGCashDeskService.MyInstance.BeginPersistenceWasCalled)
                                 Next
                             End If
                         End If
