@@ -128,6 +128,7 @@ Module StockHelper
 
         ' The result reflects only GGStock.Init. A failed or empty stock load still returns True,
         ' but leaves IsStockEnabled False.
+        initOK = initSuccess
         Return initSuccess
     End Function
 
