@@ -223,6 +223,8 @@ Public Class GGDTAPublish
                     currentGroup = priceGroups(priceGroupId.Value)
                     productInfo = vbTab + vbTab + getLocalizedItemBylanguage(currentGroup.Name, GetDTALanguageCode(GDataGDGlobal_definst.GD.GetLanguageFromString(GBasicGBGlobal_definst.GB.Language)))
                     productInfo = productInfo + " (" + CleanCode(currentGroup.Id) + ")"
+                Else
+                    productInfo = vbTab + vbTab
                 End If
 
                 If calculationsetting.Contains(priceGroupId.Value) Then
