@@ -3,7 +3,7 @@ Imports Skidata.CashDeskServices
 Imports Xunit
 
 ''' <summary>
-''' The button pads of the host's screens and the actions their buttons carry (job 71).
+''' The button pads of the host's screens and the actions their buttons carry.
 ''' </summary>
 Public Class ActionPadTests
 

@@ -5,7 +5,7 @@ Imports Xunit
 ''' <summary>
 ''' What a sold line carries beside its product: additional products, attributes and their
 ''' edition, the ticket medium, a discount, the reference of a cancellation, the end customer, and
-''' the attributes of a payment (jobs 47-53, 60).
+''' the attributes of a payment.
 ''' </summary>
 Public Class AdditionalDataTests
 

@@ -4,7 +4,7 @@ Imports Xunit
 
 ''' <summary>
 ''' Sales to contract (B2B) customers: the choice of the customer, its voucher, its contract price,
-''' the on-account payment and the move of a closed sale to another customer (jobs 40, 58, 83, 84).
+''' the on-account payment and the move of a closed sale to another customer.
 ''' </summary>
 Public Class B2BCustomerTests
 

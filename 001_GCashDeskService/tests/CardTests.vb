@@ -3,7 +3,7 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' Cards and tickets (jobs 73-82): a card is read from the reader (the id held to it) or typed, its
+''' Cards and tickets: a card is read from the reader (the id held to it) or typed, its
 ''' applications and permissions come from the access-control stand-in, which holds the example's
 ''' card 1-04A1B2C3 and what the tests sell.
 ''' </summary>

@@ -3,8 +3,8 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' The cash desk's devices as the host drives them: the payment terminal (61), the cash drawer
-''' (62) and the fiscal device (shift open and close, transaction close); what they were sent is
+''' The cash desk's devices as the host drives them: the payment terminal, the cash drawer
+''' and the fiscal device (shift open and close, transaction close); what they were sent is
 ''' in run\local\Devices\&lt;device&gt;.txt.
 ''' </summary>
 Public Class DeviceTests
@@ -113,7 +113,7 @@ End Class
 
 ''' <summary>
 ''' Runs with the shutdown (its name holds "Shutdown", see ShutdownLast): Dispose closes the
-''' fiscal shift and the fiscal device and ends the payment terminal (5).
+''' fiscal shift and the fiscal device and ends the payment terminal.
 ''' </summary>
 Public Class DeviceShutdownTests
 

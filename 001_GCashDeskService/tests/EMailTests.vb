@@ -2,7 +2,7 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' E-mail (72): the company's mail settings, sent over SMTP to the local receiver.
+''' E-mail: the company's mail settings, sent over SMTP to the local receiver.
 ''' </summary>
 Public Class EMailTests
 

@@ -5,8 +5,8 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' Invoices and delivery notes of a closed sale (job 37) and the invoice of a sale found from the
-''' report menu (job 70). The invoice settings are the configurator's preferences, another plug-in
+''' Invoices and delivery notes of a closed sale and the invoice of a sale found from the
+''' report menu. The invoice settings are the configurator's preferences, another plug-in
 ''' of the host: the tests register one for their time.
 ''' </summary>
 Public Class InvoiceTests

@@ -6,7 +6,7 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' Issuing (jobs 64-68): the sold tickets printed and encoded, receipts and duplicates, as the
+''' Issuing: the sold tickets printed and encoded, receipts and duplicates, as the
 ''' host drives them once the sale is paid. The printers write what they print to
 ''' run\local\Devices\Printer&lt;code&gt;.txt: printer 1 the key cards, printer 2 the paper.
 ''' </summary>

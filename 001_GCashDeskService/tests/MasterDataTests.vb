@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' The master data the head office sends to the desk (job 4). It changes a price, so its
+''' The master data the head office sends to the desk. It changes a price, so its
 ''' collection runs after the others but the shutdown (see ShutdownLast).
 ''' </summary>
 Public Class MasterDataTests

@@ -2,8 +2,7 @@ Imports Skidata.CashDeskServices
 Imports Xunit
 
 ''' <summary>
-''' A sale on a miles card: the loyalty logo of the transaction and the discount its miles allow
-''' (job 39).
+''' A sale on a miles card: the loyalty logo of the transaction and the discount its miles allow.
 ''' </summary>
 Public Class MilesTests
 

@@ -4,7 +4,7 @@ Imports Skidata.Services
 Imports Xunit
 
 ''' <summary>
-''' The online view (jobs 10-12): the servers the cash desk works with, the access control's
+''' The online view: the servers the cash desk works with, the access control's
 ''' counters and the reconnection of servers gone offline, from the state of the stand-ins.
 ''' </summary>
 Public Class OnLineTests

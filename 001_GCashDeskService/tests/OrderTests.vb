@@ -4,7 +4,7 @@ Imports Xunit
 
 ''' <summary>
 ''' Orders, quotes and order payments of the customer server at the till, and the private
-''' customers and families they belong to (jobs 85-90).
+''' customers and families they belong to.
 ''' </summary>
 Public Class OrderTests
 

@@ -45,8 +45,8 @@ Public Module ReportText
 End Module
 
 ''' <summary>
-''' The shift reports (job 69) and the reports of one transaction, product or payment (34, 46,
-''' 59), read after sales made in each test. The shift's figures add up the sales of every test
+''' The shift reports and the reports of one transaction, product or payment,
+''' read after sales made in each test. The shift's figures add up the sales of every test
 ''' of the run, so each test compares the report before and after its own sale.
 ''' </summary>
 Public Class ReportTests
@@ -206,7 +206,7 @@ Public Class ReportTests
     End Sub
 
     ''' <summary>
-    ''' No job of this issue recycles a card (job 77 does): the report is read as the menu gives
+    ''' This test recycles no card (the card tests do): the report is read as the menu gives
     ''' it, with the shift it belongs to.
     ''' </summary>
     <Fact>
