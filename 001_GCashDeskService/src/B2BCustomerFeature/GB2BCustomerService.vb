@@ -705,8 +705,7 @@ Public Class GB2BCustomerService
                     Dim productAttributes() As Services.AttributeView = GProductAdditionalDataService.MyInstance.GetProductAttributes(login, shift, transaction, mainsProductView, productIndex)
                     If Not productAttributes Is Nothing AndAlso productAttributes.Length > 0 Then
                         For Each productAttribute As Services.AttributeView In productAttributes
-                            Dim temp As Skidata.Services.AttributeView = productAttribute
-                            temp.Id = Guid.NewGuid.ToString
+                            productAttribute.Id = Guid.NewGuid.ToString
                             statusModification = GProductAdditionalDataService.MyInstance.AddProductAttribute(login, shift, resAllSOperation, productView, productIndex, productAttribute)
                             If Not statusModification Is Nothing AndAlso statusModification.Value = False Then
                                 Return Nothing
@@ -737,14 +736,12 @@ Public Class GB2BCustomerService
                 soperation.CurrencyAmount.Value = CDbl(price)
             End If
             paymentView = GetPaymentOperationViewFrom(soperation)
-            Dim temp As Skidata.Services.PaymentOperationView = paymentView
-            temp.Id = Guid.NewGuid.ToString
+            paymentView.Id = Guid.NewGuid.ToString
             statusModification = TransactionServiceManager.MyInstance.AddPaymentOperation(login, shift, resAllSOperation, paymentView)
             If Not statusModification Is Nothing AndAlso statusModification.Value = True Then
                 If Not paymentAttributes Is Nothing AndAlso paymentAttributes.Length > 0 Then
                     For Each paymentAttribute As Services.AttributeView In paymentAttributes
-                        Dim temp1 As Skidata.Services.AttributeView = paymentAttribute
-                        temp1.Id = Guid.NewGuid.ToString
+                        paymentAttribute.Id = Guid.NewGuid.ToString
                         statusModification = GPaymentAdditionalDataService.MyInstance.AddPaymentAttribute(login, shift, resAllSOperation, paymentView, paymentAttribute)
                         If statusModification Is Nothing OrElse statusModification.Value = False Then
                             Exit For
