@@ -238,7 +238,7 @@ Partial Friend Module HelperModule
                                     ' No value: the addressee fields are left as they are.
                                 ElseIf _cAttributeItem.Value.GetType Is GetType(B2CCustomerView) Then
                                     Dim RB2CCustomer = CType(_cAttributeItem.Value, B2CCustomerView)
-                                    _cAddresseeData.Name = CType(RB2CCustomer, B2CCustomerView).StringRepresentation
+                                    _cAddresseeData.Name = RB2CCustomer.StringRepresentation
                                     _cAddresseeData.Address1 = RB2CCustomer.Address1
                                     _cAddresseeData.Address2 = RB2CCustomer.Address2
                                     _cAddresseeData.Address3 = RB2CCustomer.Address3
