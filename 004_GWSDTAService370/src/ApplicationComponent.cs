@@ -32,9 +32,9 @@ namespace GWSDTAService370
                 if (config.ACType == (GDeclaration.EControlType.eAC_370))
                 {
                     isFound = true;
-                    // The cast goes through object so the compiler accepts the downcast; a config
-                    // tagged eAC_370 that is not a Config370 throws InvalidCastException here.
-                    GDta.GDTAPersist.Config370 config370 = (GDta.GDTAPersist.Config370)(object)config;
+                    // A config tagged eAC_370 that is not a Config370 throws InvalidCastException
+                    // here.
+                    GDta.GDTAPersist.Config370 config370 = (GDta.GDTAPersist.Config370)config;
 
                     if (!config370.WebCashDesks.Any())
                     {
