@@ -270,9 +270,9 @@ Partial Friend Module HelperModule
 
             'cash movement label 
             If login.LoginMode = Skidata.CashDeskServices.LoginModeEnum.User Then
-                tmpSOperation.Label.Value &= GGlobal.MyGMessage.FindMessage(6, 42)
+                tmpSOperation.Label.Value &= FindMessage(LocalizationEnum.Adjustment)
             Else
-                tmpSOperation.Label.Value &= GGlobal.MyGMessage.FindMessage(6, 41)
+                tmpSOperation.Label.Value &= FindMessage(LocalizationEnum.Transaction)
             End If
             ' Str puts a leading space before non-negative numbers, so Trim removes it before the
             ' transaction number is joined to the label.
@@ -385,9 +385,9 @@ Partial Friend Module HelperModule
             tmp_GSOperation.TicketCompanyCode.Value = paymentType.CompanyCode.Value
             tmp_GSOperation.TicketLabel.Value = GGlobal.MyGData.GetLabel(paymentType)
             If tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.Payment Then
-                tmp_GSOperation.Label.Value = GGlobal.MyGMessage.FindMessage(6, 0)
+                tmp_GSOperation.Label.Value = FindMessage(LocalizationEnum.Payment)
             ElseIf tmp_GSOperation.OperationType = GSale.GDeclaration.EOperation.Refund Then
-                tmp_GSOperation.Label.Value = GGlobal.MyGMessage.FindMessage(6, 1)
+                tmp_GSOperation.Label.Value = FindMessage(LocalizationEnum.Refund)
             End If
             tmp_GSOperation.Label.Value &= " " & GGlobal.MyGData.GetLabel(paymentType)
         Else
