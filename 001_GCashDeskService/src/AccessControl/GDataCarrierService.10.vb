@@ -254,8 +254,7 @@ Partial Public Class GDataCarrierService
 
         ' The upper bound is evaluated once, before the first pass, while boolresult is still
         ' True, so the loop runs over indexes 1 to Count, stopping at the first failed AddNew, and
-        ' reads the collection as 1-based. An
-        ' empty list skips the loop and returns True.
+        ' reads the collection as 1-based. An empty list skips the loop and returns True.
         For i = 1 To (Request.RRecycledKeycards.Count) And boolresult
             ' The same mRecykeyCard instance serves every serial. Each field is set again on every
             ' pass before AddNew.
