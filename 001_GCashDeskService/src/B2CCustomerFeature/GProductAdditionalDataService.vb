@@ -159,7 +159,7 @@ Namespace B2CCustomerFeature
                                                         String.Concat(CType(lAttributeType, PictureAttributeTypeView).PicturePath, "\", lNewPhotoFileName), True)
                                     lMiString = lNewPhotoFileName
                                 Catch ex As Exception
-                                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                                    TraceException(ex)
                                     lMiString = Nothing
                                 End Try
                             Else
