@@ -522,6 +522,7 @@ Namespace StockFeature
                                 ' type.
                                 Dim myValue As Services.ListItemView = attribute.Value
                                 Dim pendingFlows As New List(Of KeyValuePair(Of GStock.GContingent, Date))
+                                Dim qte As Integer = CShort(IIf(GGlobal.MyGSale.IsCancelOperation(aSOperation.OperationType), -1, 1)) * productOperation.Quantity
                                 For Each myContingent As GStock.GContingent In StockHelper.ContingentList
                                     If myContingent.CalendarCode.Value = CalCode AndAlso myContingent.PeriodTypeCode.Value = GGBasic.GetCodeFromId(myValue.Id).Value Then
                                         Dim aPeriodType As New GData.GPeriodType
@@ -532,7 +533,6 @@ Namespace StockFeature
                                         Dim aPeriod As New GData.GPeriod
 
                                         If GGlobal.MyGData.FindPeriodWithDate(aSOperation.StartValidityDate, aPeriodType, aPeriod) Then
-                                            Dim qte As Integer = CShort(IIf(GGlobal.MyGSale.IsCancelOperation(aSOperation.OperationType), -1, 1)) * productOperation.Quantity
                                             ' The quantity is booked only if it fits the free room
                                             ' at the period start. Example: with 5 free, 3 is
                                             ' booked and 6 is rejected. A cancel operation gives a
@@ -549,7 +549,6 @@ Namespace StockFeature
                                     End If
                                 Next
                                 For Each pending As KeyValuePair(Of GStock.GContingent, Date) In pendingFlows
-                                    Dim qte As Integer = CShort(IIf(GGlobal.MyGSale.IsCancelOperation(aSOperation.OperationType), -1, 1)) * productOperation.Quantity
                                     Dim gcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.UserCode.Value, login.CompanyId)
                                     Dim CDcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskCode.Value, login.CompanyId)
                                     Dim CDModelcode As New GBasic.GCodeAndCompany(GGlobal.MyGSale.SCashState.CashDeskModelCode.Value, login.CompanyId)
