@@ -61,6 +61,8 @@ Partial Friend Module HelperModule
         Dim GCOM As GData.GCompany = Nothing
         If Not login Is Nothing Then
             GCOM = GetGCompany(login.CompanyId)
+        Else
+            GCOM = GetGCompany(GSOMain.CompanyCode.Value)
         End If
 
         Dim GSO = New GSale.GSOperation
@@ -431,8 +433,8 @@ Partial Friend Module HelperModule
                     End If
                     ' This query runs once per printed operation. Fill appends to
                     ' AdditionalAttribute, so the table collects the rows of all operations. GCOM
-                    ' is set only when login is given, and it is read here and throughout the
-                    ' company section. Without the journal's database provider the query fails,
+                    ' is the login's company, else the sale's, and it is read here and throughout
+                    ' the company section. Without the journal's database provider the query fails,
                     ' and the invoice goes on without the attributes.
                     Try
                         Dim MyCommandAdditionalAttribute As New OleDb.OleDbDataAdapter("SELECT * FROM [SSaleMoreInfo] WHERE [CompanyCode]=? AND [SCashState_InternalRef]=? AND [SOperation_InternalRef]=?", GetDatabaseConnectionString)

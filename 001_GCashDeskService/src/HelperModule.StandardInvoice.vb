@@ -55,6 +55,8 @@ Partial Module HelperModule
         Dim GCOM As GData.GCompany = Nothing
         If Not login Is Nothing Then
             GCOM = GetGCompany(login.CompanyId)
+        Else
+            GCOM = GetGCompany(GSOMain.CompanyCode.Value)
         End If
 
         ' The receipt number is given once per transaction, as for the reduced invoice: the cash

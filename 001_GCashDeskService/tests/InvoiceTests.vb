@@ -148,8 +148,10 @@ Public Class InvoiceTests
 
         Dim text = Render(Transactions.GetInvoiceReport(Login, Shift, transaction, Nothing, invoice))
 
-        Dim amounts = Rows(text, "SOperation").Where(Function(l) l("OperationType") <> "1").Select(Function(l) Math.Round(Double.Parse(l("Amount"), Globalization.CultureInfo.InvariantCulture), 2))
-        Assert.Equal({49.9, 34.93, 84.83}, amounts)
+        Dim amounts = Function(report As String) Rows(report, "SOperation").Where(Function(l) l("OperationType") <> "1").Select(Function(l) Math.Round(Double.Parse(l("Amount"), Globalization.CultureInfo.InvariantCulture), 2))
+        Assert.Equal({49.9, 34.93, 84.83}, amounts(text))
+        ' A report built without a login takes the sale's company.
+        Assert.Equal({49.9, 34.93, 84.83}, amounts(Render(Transactions.GetInvoiceReport(Nothing, Shift, transaction, Nothing, invoice))))
     End Sub
 
     <Fact>
