@@ -842,7 +842,7 @@ namespace GWSDTAService
             }
             if (string.IsNullOrEmpty(sellerId))
             {
-                sellerId = orderInfo.Seller.TicketSellerID;
+                sellerId = orderInfo.Seller?.TicketSellerID;
             }
             return sellerId;
         }

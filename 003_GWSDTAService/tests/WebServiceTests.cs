@@ -111,6 +111,10 @@ namespace GWSDTAService.Tests {
       Assert.StartsWith("R", ticket["ACReservationNumber"].ToString());
       Assert.Equal("", Row("TicketItem", "B1-2")["ACReservationNumber"]);
       Assert.Equal("Berger", Table("GB2CContact").Select("ContactID = 'C10000042'").Single()["LastName"]);
+      // An order may come without its seller: the web cash desk of the company books it.
+      var unsold = NewOrder("B6", Tickets("B6-T", "DAY", Ticket("B6-1", "A6")));
+      unsold.Seller = null;
+      Assert.Equal(new[] { "0 OK" }, Errors(Book(unsold)));
     }
 
     [Fact]
